@@ -236,6 +236,26 @@ Partial Public Class PelriRiaScriptsMenu : Inherits Script
         End If
     End Sub
 
+    ''' <summary>
+    ''' Handler of the "add" command. Parameter holds the sender's GUID, the entry's name and its
+    ''' preview image path. The entry is listed and the sender is answered with "added".
+    ''' </summary>
+    Private Sub addMenuItem(ByVal sender As GTA.Script, ByVal Parameter As GTA.ObjectCollection)
+        tmpMenuItem = New TmenuItems
+        tmpMenuItem.gui = New Guid(CStr(Parameter(0)))
+        tmpMenuItem.display_name = CStr(Parameter(1))
+        tmpMenuItem.sPreviewImg = CStr(Parameter(2))
+        Try
+            tmpMenuItem.tex = New Texture(System.IO.File.ReadAllBytes((tmpMenuItem.sPreviewImg)))
+            tmpMenuItem.bDrawTex = True
+        Catch
+            tmpMenuItem.bDrawTex = False
+        End Try
+        menuItems.Add(tmpMenuItem)
+        mMenu.addItem("", tmpMenuItem.display_name, "", "", tmpMenuItem.sPreviewImg, tmpMenuItem)
+        Me.SendScriptCommand(tmpMenuItem.gui, "added")
+    End Sub
+
     Private Sub general_tick(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Tick
         If mMenu.main_tick() Then Me.enterPressed()
         If gunzMenu.main_tick() Then Me.enterPressed()

@@ -423,7 +423,7 @@ Partial Public Class SomeNativeCalls
     End If
     h = New Size(w, h2)
     Dim bmp As New Bitmap(w, h2)
-    Dim g = Graphics.FromImage(bmp)
+    Dim g = System.Drawing.Graphics.FromImage(bmp)
     If bWindowed = True Then
       g.CopyFromScreen(New Point(Game.Resolution.Width * 0.055, Game.Resolution.Height * 0.055), New Point(0, 0), h)
     Else

@@ -1,0 +1,14 @@
+#!/usr/bin/env bash
+# Builds both scripts and the stand-in host (stubs/), lays out the game folder game/ and starts the
+# host there. Type the host's commands on standard input (see README).
+set -e
+cd "$(dirname "$0")"
+dotnet build ScriptMods.sln -c Release -nologo -v q -clp:ErrorsOnly >&2
+mkdir -p game/scripts
+ln -sfn scripts game/Scripts
+cp stubs/bin/Release/net48/ScriptHookDotNet.exe game/
+for part in 001_part 002_My; do
+  [ -d "$part/src/bin/Release/net48" ] && cp "$part"/src/bin/Release/net48/*.dll game/scripts/
+done
+cd game
+MONO_IOMAP=all exec mono ScriptHookDotNet.exe

@@ -1,0 +1,262 @@
+' Stand-in for the game's script hook (ScriptHookDotNet): the enumerations the scripts name. Not the real host.
+
+Namespace GTA
+
+    Public Enum ColorIndex
+        AgateGreen
+        AlabasterSolid
+        AntelopeBeige
+        AnthraciteGrayPoly
+        ArcticPearl
+        ArcticWhite
+        AscotGray
+        BisqueFrostPoly
+        BistonBrownPoly
+        Black
+        BlackPoly
+        BlazeRed
+        Blue
+        BrightBluePoly
+        BrightBluePoly2
+        BrightBluePoly3
+        BrightRed
+        BrightRed2
+        BrilliantRedPoly
+        BrilliantRedPoly2
+        CabernetRedPoly
+        CherryRed
+        ClassicRed
+        ClearCrystalBlueFrostPoly
+        ConcordBluePoly
+        CopperBeige
+        CrystalBluePoly
+        CurrantBluePoly
+        CurrantRedPoly
+        CurrantRedSolid
+        DarkBeechwoodPoly
+        DarkGreenPoly
+        DarkSablePoly
+        DarkSapphireBluePoly
+        DarkTitaniumPoly
+        DeepJewelGreen
+        DesertRed
+        DesertRed2
+        DesertTaupePoly
+        DiamondBluePoly
+        ElectricCurrantRedPoly
+        Flax
+        FormulaRed
+        FrostWhite
+        GarnetRedPoly
+        GracefulRedMica
+        GrayPoly
+        Green
+        Green2
+        GunMetalPoly
+        HarborBluePoly
+        HoneyBeigePoly
+        Hoods
+        JasperGreenPoly
+        LammyOrange
+        LammyYellow
+        LightBeechwoodPoly
+        LightBlueGrey
+        LightChampagnePoly
+        LightCrystalBluePoly
+        LightDriftwoodPoly
+        LightIvory
+        LightSapphireBluePoly
+        LightSapphireBluePoly2
+        LightTitaniumPoly
+        MalachitePoly
+        MarinerBlue
+        MediumBeechwoodPoly
+        MediumCabernetSolid
+        MediumFlax
+        MediumGarnetRedPoly
+        MediumGrayPoly
+        MediumGrayPoly2
+        MediumMauiBluePoly
+        MediumRedSolid
+        MediumSandalwoodPoly
+        MediumSapphireBlueFiremist
+        MediumSapphireBluePoly
+        MellowBurgundy
+        MidnightBlue
+        NassauBluePoly
+        NauticalBluePoly
+        OxfordWhiteSolid
+        PastelAlabaster
+        PastelAlabasterSolid
+        PetrolBlueGreenPoly
+        PewterGrayPoly
+        PoliceCarBlue
+        PoliceWhite
+        PorcelainSilverPoly
+        PuebloBeige
+        RaceYellowSolid
+        RioRed
+        SandalwoodFrostPoly
+        SaxonyBluePoly
+        SeafoamPoly
+        SeafoamPoly2
+        SecuricorDarkGreen
+        SecuricorDarkGreen2
+        SecuricorLightGray
+        ShadowSilverPoly
+        SilverPoly
+        SilverStonePoly
+        SilverStonePoly2
+        SlateGray
+        SmokeSilverPoly
+        SpinnakerBlueSolid
+        SteelBluePoly
+        SteelGrayPoly
+        SteelGrayPoly2
+        StrikingBlue
+        SurfBlue
+        TaxiYellow
+        TaxiYellow2
+        TempleCurtainPurple
+        TitaniumFrostPoly
+        TorchRed
+        TorinoRedPearl
+        TurismoRed
+        TwilightBluePoly
+        TwilightBluePoly2
+        UltraBluePoly
+        VermilionSolid
+        VeryRed
+        VeryWhite
+    End Enum
+
+    Public Enum Weapon
+        Unarmed = 0
+        Melee_BaseballBat = 1
+        Melee_PoolCue = 2
+        Melee_Knife = 3
+        Thrown_Grenade = 4
+        Thrown_Molotov = 5
+        Handgun_Glock = 7
+        Handgun_DesertEagle = 9
+        Shotgun_Basic = 10
+        Shotgun_Baretta = 11
+        SMG_Uzi = 12
+        SMG_MP5 = 13
+        Rifle_AK47 = 14
+        Rifle_M4 = 15
+        SniperRifle_Basic = 16
+        SniperRifle_M40A1 = 17
+        Heavy_RocketLauncher = 18
+    End Enum
+
+    Public Enum GameKey
+        MoveForward
+        MoveBackward
+        MoveLeft
+        MoveRight
+        Sprint
+        Crouch
+        Jump
+        EnterCar
+        Attack
+        Aim
+    End Enum
+
+    Public Enum VehicleSeat
+        None = -3
+        AnyPassenger = -2
+        Driver = -1
+        RightFront = 0
+        LeftRear = 1
+        RightRear = 2
+    End Enum
+
+    Public Enum BlipIcon
+        Misc_Destination = 0
+        StuntJump = 75
+    End Enum
+
+    Public Enum BlipColor
+        White = 0
+        Red = 1
+        Green = 2
+        Cyan = 3
+        Yellow = 66
+    End Enum
+
+    Public Enum BlipDisplay
+        Hidden = 0
+        ArrowOnly = 1
+        MapOnly = 2
+        ArrowAndMap = 3
+    End Enum
+
+    Public Enum AnimationFlags
+        None = 0
+        Unknown01 = 1
+        Unknown05 = 16
+    End Enum
+
+    Public Enum Bone
+        Root = 0
+        Head = 1205
+        LeftHand = 1232
+        RightHand = 1252
+    End Enum
+
+    Public Enum IntegerStatistic
+        TimesBusted
+        TimesDied
+    End Enum
+
+    Public Enum ExplosionType
+        [Default] = 0
+        Molotov = 1
+        Rocket = 2
+        Grenade = 3
+    End Enum
+
+    Public Enum GroundType
+        Highest
+        Lowest
+        Closest
+        NextBelowCurrent
+        NextAboveCurrent
+    End Enum
+
+    Public Enum PedType
+        Civilian
+        Cop
+        Criminal
+    End Enum
+
+    Public Enum RelationshipGroup
+        Civillian_Male
+        Bum
+        Criminal
+        Dealer
+        Prostitute
+        Cop
+    End Enum
+
+    Public Enum FontScaling
+        Pixel
+        ScreenUnits
+        FontSize
+    End Enum
+
+    Public Enum FontEffect
+        None
+        Shadow
+        Edge
+        Outline
+    End Enum
+
+    Public Enum TextAlignment
+        Left
+        Center
+        Right
+    End Enum
+
+End Namespace
