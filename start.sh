@@ -6,6 +6,9 @@ cd "$(dirname "$0")"
 dotnet build ScriptMods.sln -c Release -nologo -v q -clp:ErrorsOnly >&2
 mkdir -p game/scripts
 ln -sfn scripts game/Scripts
+# the game's own data file that the skate script adds its board models to
+mkdir -p game/pc/data/maps/props/commercial
+[ -f game/pc/data/maps/props/commercial/clothes.ide ] || printf 'objs\nend\n' > game/pc/data/maps/props/commercial/clothes.ide
 cp stubs/bin/Release/net48/ScriptHookDotNet.exe game/
 for part in 001_part 002_My; do
   [ -d "$part/src/bin/Release/net48" ] && cp "$part"/src/bin/Release/net48/*.dll game/scripts/

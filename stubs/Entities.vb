@@ -17,6 +17,8 @@ Namespace GTA
         Friend deleted As Boolean
         Friend attachedTo As HandleObject
         Friend attachOffset As Vector3
+        ''' <summary>Degrees a second, as SET_OBJECT_INITIAL_ROTATION_VELOCITY sets it.</summary>
+        Friend angVel As Vector3
         Friend anims As New Dictionary(Of String, PlayingAnim)(StringComparer.OrdinalIgnoreCase)
 
         Protected Sub New(ByVal m As Model, ByVal position As Vector3)
@@ -44,7 +46,7 @@ Namespace GTA
 
         Public Property Heading As Single
             Get
-                Return Rotation.Z
+                Return ((Rotation.Z Mod 360.0F) + 360.0F) Mod 360.0F
             End Get
             Set(ByVal value As Single)
                 value = value Mod 360.0F
@@ -97,15 +99,42 @@ Namespace GTA
             attachedTo = Nothing
         End Sub
 
+        ''' <summary>Follows the parent at the offset (turned with it). A link that would close a
+        ''' loop is not made: the parent stays free.</summary>
         Friend Sub AttachTo(ByVal parent As HandleObject, ByVal offset As Vector3)
+            Dim p As HandleObject = parent
+            While p IsNot Nothing
+                If p Is Me Then Return
+                p = p.attachedTo
+            End While
             attachedTo = parent
             attachOffset = offset
-            pos = parent.Position + offset
+            pos = parent.GetOffsetPosition(offset)
         End Sub
+
+        ''' <summary>The chain of things this one is attached to, nearest first.</summary>
+        Friend Function AttachChain() As String
+            Dim s As String = ""
+            Dim p As HandleObject = attachedTo
+            While p IsNot Nothing
+                s &= If(s = "", "", ", on ") & "#" & p.Handle & " " & p.ToString()
+                p = p.attachedTo
+            End While
+            Return s
+        End Function
 
         Public Sub ApplyForce(ByVal direction As Vector3, Optional ByVal rotation As Vector3 = Nothing)
             Velocity += direction
         End Sub
+
+        Public Sub ApplyForceRelative(ByVal direction As Vector3, Optional ByVal rotation As Vector3 = Nothing)
+            ApplyForce(GetOffsetPosition(direction) - Position, rotation)
+        End Sub
+
+        ''' <summary>Two things touch when they are less than a unit apart.</summary>
+        Public Function isTouching(ByVal other As HandleObject) As Boolean
+            Return other IsNot Nothing AndAlso other IsNot Me AndAlso Position.DistanceTo(other.Position) < 1
+        End Function
 
         Public Property isRequiredForMission As Boolean
         Public Property CurrentRoom As Room
@@ -157,6 +186,7 @@ Namespace GTA
         Public Property isRagdoll As Boolean
         Public Property WantedByPolice As Boolean
         Public Property PreventRagdoll As Boolean
+        Public Property Gender As Gender = Gender.Male
         Public Property RelationshipGroup As RelationshipGroup
         Public Property PedType As PedType
         Friend ReadOnly myWeapons As WeaponCollection
@@ -247,8 +277,9 @@ Namespace GTA
         Friend Sub New(ByVal ped As Ped)
             p = ped
         End Sub
-        Public Sub Play(ByVal animSet As AnimationSet, ByVal name As String, ByVal speed As Single, Optional ByVal flags As AnimationFlags = AnimationFlags.None)
-            World.PlayAnim(p, animSet.Name, name, speed, (flags And AnimationFlags.Unknown05) <> 0)
+        ''' <summary>blendSpeed only blends; the animation plays at speed 1. Unknown05 loops it.</summary>
+        Public Sub Play(ByVal animSet As AnimationSet, ByVal name As String, ByVal blendSpeed As Single, Optional ByVal flags As AnimationFlags = AnimationFlags.None)
+            World.PlayAnim(p, animSet.Name, name, 1, (flags And AnimationFlags.Unknown05) <> 0)
         End Sub
         Public Function isPlaying(ByVal animSet As AnimationSet, ByVal name As String) As Boolean
             Return World.IsPlayingAnim(p, animSet.Name, name)
@@ -269,7 +300,7 @@ Namespace GTA
         End Sub
         Public Sub FleeFromChar(ByVal other As Ped)
         End Sub
-        Public Sub FightAgainst(ByVal other As Ped)
+        Public Sub FightAgainst(ByVal other As Ped, Optional ByVal ms As Integer = -1)
         End Sub
         Public Sub CruiseWithVehicle(ByVal v As Vehicle, ByVal speed As Single, ByVal obeyTraffic As Boolean)
         End Sub
@@ -307,7 +338,7 @@ Namespace GTA
         Friend Sub New(ByVal ped As Ped)
             p = ped
         End Sub
-        Public Sub Start()
+        Public Sub Start(Optional ByVal ms As Integer = -1)
             p.isRagdoll = True
         End Sub
     End Class
@@ -368,6 +399,12 @@ Namespace GTA
         End Sub
         Public Shared Widening Operator CType(ByVal w As WeaponInfo) As Weapon
             Return w.Type
+        End Operator
+        Public Shared Operator =(ByVal a As WeaponInfo, ByVal b As Weapon) As Boolean
+            Return a.Type = b
+        End Operator
+        Public Shared Operator <>(ByVal a As WeaponInfo, ByVal b As Weapon) As Boolean
+            Return a.Type <> b
         End Operator
     End Class
 
@@ -463,7 +500,7 @@ Namespace GTA
         End Property
         Public Property Heading As Single
             Get
-                Return Rotation.Z
+                Return ((Rotation.Z Mod 360.0F) + 360.0F) Mod 360.0F
             End Get
             Set(ByVal value As Single)
                 Rotation = New Vector3(Rotation.X, Rotation.Y, value)
@@ -490,6 +527,13 @@ Namespace GTA
         Friend Sub New(ByVal p As Ped)
             ch = p
         End Sub
+        ''' <summary>A ped is the player when it is the player's character.</summary>
+        Public Shared Operator =(ByVal p As Ped, ByVal pl As Player) As Boolean
+            Return pl IsNot Nothing AndAlso Object.ReferenceEquals(p, pl.Character)
+        End Operator
+        Public Shared Operator <>(ByVal p As Ped, ByVal pl As Player) As Boolean
+            Return Not p = pl
+        End Operator
         Public ReadOnly Property Character As Ped
             Get
                 Return ch

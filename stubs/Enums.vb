@@ -259,4 +259,9 @@ Namespace GTA
         Right
     End Enum
 
+    Public Enum Gender
+        Male
+        Female
+    End Enum
+
 End Namespace

@@ -158,7 +158,7 @@ Namespace GTA
             For Each e As HandleObject In World.entities
                 Dim s As String = "#" & e.Handle & " " & e.ToString() & " at " & e.Position.ToString() & " health " & e.Health
                 If e Is World.player.Character Then s &= " (player)"
-                If e.attachedTo IsNot Nothing Then s &= " attached to #" & e.attachedTo.Handle & " " & e.attachedTo.ToString()
+                If e.attachedTo IsNot Nothing Then s &= " attached to " & e.AttachChain()
                 If Not e.Visible Then s &= " (hidden)"
                 r.Add(s)
             Next

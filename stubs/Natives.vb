@@ -116,6 +116,9 @@ Namespace GTA
             Add("SET_OBJECT_ANIM_CURRENT_TIME", Sub(a) World.FindAnim(Ent(Of HandleObject)(a, 0), CStr(a(2)), CStr(a(1)))?.SetTime(Num(a, 3)))
             Add("SET_OBJECT_ANIM_SPEED", Sub(a) SetSpeed(World.FindAnim(Ent(Of HandleObject)(a, 0), CStr(a(2)), CStr(a(1))), Num(a, 3)))
 
+            Add("IS_OBJECT_PLAYING_ANIM", Function(a) World.IsPlayingAnim(Ent(Of HandleObject)(a, 0), CStr(a(2)), CStr(a(1))))
+            Add("SET_OBJECT_INITIAL_ROTATION_VELOCITY", Sub(a) Ent(Of HandleObject)(a, 0).angVel = New Vector3(CSng(Helper.RadianToDegree(Num(a, 1))), CSng(Helper.RadianToDegree(Num(a, 2))), CSng(Helper.RadianToDegree(Num(a, 3)))))
+
             ' weapons
             Add("IS_CHAR_ARMED", Function(a) Ent(Of Ped)(a, 0).Weapons.CurrentType <> Weapon.Unarmed)
             Add("GIVE_DELAYED_WEAPON_TO_CHAR", Sub(a)

@@ -48,8 +48,11 @@ Namespace GTA
             End Get
         End Property
 
-        Public Function Exists(ByVal o As HandleObject) As Boolean
-            Return o IsNot Nothing AndAlso o.Exists()
+        ''' <summary>Nothing does not exist, nor does a deleted world thing; anything else does.</summary>
+        Public Function Exists(ByVal o As System.Object) As Boolean
+            If o Is Nothing Then Return False
+            If TypeOf o Is HandleObject Then Return DirectCast(o, HandleObject).Exists()
+            Return True
         End Function
 
         Public Function isKeyPressed(ByVal k As Keys) As Boolean

@@ -56,10 +56,9 @@ Namespace GTA
             Dim dt As Single = CSng(System.Math.Min(0.1, now - lastStep))
             lastStep = now
             For Each e As HandleObject In entities.ToArray()
-                If e.attachedTo IsNot Nothing Then
-                    e.pos = e.attachedTo.pos + e.attachOffset
-                ElseIf Not e.FreezePosition Then
+                If e.attachedTo Is Nothing AndAlso Not e.FreezePosition Then
                     e.pos += e.Velocity * dt
+                    e.Rotation += e.angVel * dt
                     Dim g As Single = GroundZ + e.GroundOffset
                     If e.pos.Z > g Then
                         e.Velocity -= New Vector3(0, 0, 9.8F * dt)
@@ -68,6 +67,16 @@ Namespace GTA
                         If e.Velocity.Z < 0 Then e.Velocity = New Vector3(e.Velocity.X, e.Velocity.Y, 0)
                     End If
                 End If
+            Next
+            ' attached things follow their parents, chains of up to three links
+            For i As Integer = 1 To 3
+                For Each e As HandleObject In entities
+                    If e.attachedTo IsNot Nothing Then
+                        e.pos = e.attachedTo.GetOffsetPosition(e.attachOffset)
+                        e.Rotation = e.attachedTo.Rotation
+                        e.Velocity = e.attachedTo.Velocity
+                    End If
+                Next
             Next
         End Sub
 

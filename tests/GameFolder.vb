@@ -17,6 +17,9 @@ Public Class GameFolder
         Path = IO.Path.Combine(IO.Path.GetTempPath(), "game-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(IO.Path.Combine(Path, "scripts"))
         Diagnostics.Process.Start("ln", "-s scripts """ & IO.Path.Combine(Path, "Scripts") & """").WaitForExit()
+        Dim ide As String = IO.Path.Combine(Path, "pc", "data", "maps", "props", "commercial")
+        Directory.CreateDirectory(ide)
+        File.WriteAllText(IO.Path.Combine(ide, "clothes.ide"), "objs" & vbLf & "end" & vbLf)
         File.Copy(part.Location, IO.Path.Combine(Path, "scripts", IO.Path.GetFileName(part.Location)))
         previous = Environment.CurrentDirectory
         Environment.CurrentDirectory = Path

@@ -373,41 +373,7 @@ Partial Public Class SomeNativeCalls
     Return -1
   End Function
 
-  Public Shared Function getFileHash(ByVal sFile As String) As String
-    Dim fs As New FileStream(sFile, FileMode.Open, FileAccess.Read, FileShare.Read, 8192)
-    Dim oProvider As MD5CryptoServiceProvider = New MD5CryptoServiceProvider()
-    oProvider.ComputeHash(fs)
-    fs.Close()
-    fs.Dispose()
-    Dim oBytes() As Byte = oProvider.Hash
-    Dim sBuilder As StringBuilder = New StringBuilder()
-    Dim currByte As Byte
-    For Each currByte In oBytes
-      ' X1 writes no leading zero, so a byte below 16 gives one character and the string length
-      ' varies from 16 to 32.
-      sBuilder.Append(String.Format("{0:X1}", currByte))
-    Next
-    Return sBuilder.ToString()
-  End Function
 
-  Public Shared Function getMyHash() As String
-    Dim tmpDLL As String = Assembly.GetExecutingAssembly.GetName.Name + ".dll"
-    Dim myPath As String = Directory.GetCurrentDirectory
-    Dim sFile As String = myPath + "\scripts\" + Path.GetFileName(tmpDLL)
-    ' Hashing is outside the Try, so a missing library file throws to the caller.
-    Dim myHash As String = getFileHash(sFile)
-    Try
-      If Not Directory.Exists(".\scripts\Mods.HashList\") Then Directory.CreateDirectory(".\scripts\Mods.HashList\")
-      Dim logW As StreamWriter = New StreamWriter(".\scripts\Mods.HashList\" + tmpDLL + "_hash.txt")
-      logW.Write(Path.GetFileName(Assembly.GetExecutingAssembly.GetName.Name) + ": " + myHash)
-      logW.Close()
-      logW.Dispose()
-      Return myHash
-    Catch
-    End Try
-    ' Returned when the hash file cannot be written.
-    Return "666"
-  End Function
 
   Public Shared Function TakeScreenShot(ByVal bWindowed As Boolean, ByVal path As String) As Boolean
     Dim h As Size
@@ -454,20 +420,6 @@ Partial Public Class SomeNativeCalls
     Return Nothing
   End Function
 
-  Public Shared Sub clearBlips(ByVal blipId As BlipIcon, Optional ByVal pos As Vector3 = Nothing, Optional ByVal round As Double = 5)
-    Try
-      Dim b As Blip = Native.Function.Call(Of Blip)("GET_FIRST_BLIP_INFO_ID", CInt(blipId))
-      While Not b Is Nothing
-        Try
-          ' An empty position deletes every blip of this icon, as does a position at the origin.
-          If pos = Nothing OrElse pos.DistanceTo2D(b.Position) < round Then b.Delete()
-          b = Native.Function.Call(Of Blip)("GET_NEXT_BLIP_INFO_ID", CInt(blipId))
-        Catch
-        End Try
-      End While
-    Catch
-    End Try
-  End Sub
 
   Public Shared Sub debugListAdd(ByVal sMsg As String)
     debugList.Add(sMsg)

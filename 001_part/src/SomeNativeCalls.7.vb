@@ -19,23 +19,6 @@ Imports System.Runtime.InteropServices
 
 Partial Public Class SomeNativeCalls
 
-    Private Sub debugMsgTick()
-        If debugList.Count = 0 Then Return
-        Dim lineWidth As Double
-        Dim lineY As Double = 100.0
-        lineWidth = 10.0
-        Dim line As String
-        For Each line In debugList
-            ' Width is 12 px per character, capped at 365, and the rectangle is centred at 10 +
-            ' width / 2, so its left edge stays at x = 10. For example, 20 characters give 240 px,
-            ' centred at 130.
-            lineWidth = Math.Min(line.Length * 12, 365)
-            drawRectX(10.0 + lineWidth / 2.0, lineY + 10.0, lineWidth, 23.0, Color.FromArgb(150, 0, 0, 0))
-            drawText(line, 10.0, CShort(lineY), Color.White, Nothing)
-            ' Lines step 16 px while boxes are 23 px tall, so the backgrounds overlap.
-            lineY += 16.0
-        Next
-    End Sub
 
     Public Shared Function isUnderWater(ByVal pos As Vector3, Optional ByVal zOffset As Double = 0) As Boolean
         Dim waterHeight As New GTA.Native.Pointer(GetType(Single))

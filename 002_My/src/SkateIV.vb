@@ -1250,6 +1250,164 @@ Public Class SkateIV
                 collisionBody.Visible = False
             End If
         End Sub
+        ''' <summary>
+        ''' The ride loop, run by general_tick on every skater each tick. It ends the get-in and
+        ''' get-off animations and, while on the board, tracks the ground and the board's speeds,
+        ''' applies kicks, the speed limit and braking, charges and fires the ollie, plays the chosen
+        ''' trick, and lands or crashes.
+        ''' </summary>
+        Public Sub tick()
+            If boy Is Nothing OrElse mySkate Is Nothing Then Exit Sub
+            the100msSubTick()
+            ' The rider stays attached until the get-off animation ends.
+            If waitGetOffAnim Then
+                If boy.Animation.isPlaying(animSet, "ped_getoff") = False Then
+                    waitGetOffAnim = False
+                    boy.Detach()
+                End If
+                Exit Sub
+            End If
+            If notInSkate Then Exit Sub
+            If waitGetInANim Then
+                If boy.Animation.isPlaying(animSet, "ped_getin") = False Then
+                    waitGetInANim = False
+                    startupRide()
+                End If
+                Exit Sub
+            End If
+            If attachCollisions() Then Exit Sub
+
+            ' Ground and speeds. The board's forward axis is its heading + 90.
+            groundPos = SomeNativeCalls.getGroundPos(mySkate.Position + Vector3.WorldUp, False)
+            groundDist = mySkate.Position.Z - groundPos.Z
+            tmpSkateVelocity = mySkate.Velocity
+            Dim fwDir As Vector3 = Helper.HeadingToDirection(mySkate.Heading + 90 + headingOffset)
+            Dim fwSpeed As Double = Vector3.Dot(tmpSkateVelocity, fwDir)
+            forwardVel = fwDir * fwSpeed
+            avgSpeedChange = avgSpeed - tmpSkateVelocity.Length
+            avgSpeed += (tmpSkateVelocity.Length - avgSpeed) * 0.2
+            Dim flatVel As New Vector3(tmpSkateVelocity.X, tmpSkateVelocity.Y, 0)
+            If flatVel.Length > 0.1 Then lastMoveDir = Vector3.Normalize(flatVel) * 0.21
+            If SkateIV.closeToHalfPipe(mySkate.Position) Then timerSinceLastHalfUse = Now
+
+            If crashCollTick() Then Exit Sub
+            grindTick()
+            If notInSkate Then Exit Sub
+
+            ' Landing: a hard landing, or one before the trick reached its minimum finish time,
+            ' is a crash. avgZVel still holds the fall speed from the ticks before touching down.
+            If wasInAir AndAlso performingGrind = False AndAlso groundDist < 0.3 AndAlso tmpSkateVelocity.Z <= 0 Then
+                wasInAir = False
+                bOllieBeingExecuted = False
+                bWaitOllieFinish = False
+                Dim bUnfinished As Boolean = actualTrick Is Nothing = False AndAlso actualTrick.bGrind = False AndAlso trickTime() < actualTrick.minFinishTime
+                If avgZVel < -15 OrElse bUnfinished Then
+                    crash()
+                    If notInSkate Then Exit Sub
+                ElseIf boy = Game.LocalPlayer.Character AndAlso bSoundsOk AndAlso bTrickRestoreTimescale = False Then
+                    soundLand.play(True)
+                End If
+                endTrick()
+                If performFirstFwKick Then
+                    performFirstFwKick = False
+                    timerAgroKick = Now - New TimeSpan(0, 0, 2)
+                    agroKick()
+                End If
+            ElseIf wasInAir = False AndAlso groundDist > 0.3 Then
+                wasInAir = True
+            End If
+            avgZVel += (tmpSkateVelocity.Z - avgZVel) * 0.5
+
+            ' The ollie charges while its key is held (chargeOllie stamps timerOllieDown) and fires
+            ' on release, higher the longer it was charged, up to one second.
+            Dim bOllieKeyDown As Boolean = Now.Subtract(timerOllieDown).TotalMilliseconds < 100
+            If bOllieKeyDown AndAlso bChargingOllie = False AndAlso (wasInAir = False OrElse performingGrind) Then
+                bChargingOllie = True
+                timerChargingOllie = Now
+            ElseIf bOllieKeyDown = False AndAlso bChargingOllie Then
+                Dim charge As Double = Math.Min(1, Now.Subtract(timerChargingOllie).TotalMilliseconds / 1000)
+                stopGrind()
+                bChargingOllie = False
+                bOllieBeingExecuted = True
+                bWaitOllieFinish = True
+                wasInAir = True
+                mySkate.Velocity += Vector3.WorldUp * (5 + 5 * charge)
+                playOllieSound()
+            End If
+            ' The ollie is over at the top of the jump. Grab tricks can start from there.
+            If bOllieBeingExecuted AndAlso wasInAir AndAlso tmpSkateVelocity.Z < 0 Then bOllieBeingExecuted = False
+
+            trickTick()
+
+            If turnLeftCoef > 0.1 AndAlso bTurningLeft = False Then turnLeftCoef = 0.1
+            If turnRightCoef > 0.1 AndAlso bTurningRight = False Then turnRightCoef = 0.1
+            bTurningLeft = False
+            bTurningRight = False
+            If performingGrind Then Exit Sub
+            keepRotationTick(SomeNativeCalls.headingDiff(targetHeading - 180, mySkate.Heading))
+
+            If wasInAir Then
+                ' No rolling sound in the air. It starts again on the ground.
+                If soundID > -1 Then SomeNativeCalls.stopSound(soundID)
+                soundID = -1
+                bStartWheelsSound = True
+                Exit Sub
+            End If
+
+            ' On the ground the board rolls along its forward axis: kicks add speed, braking takes
+            ' it away, and it never goes past maxSpeed.
+            breaking = Now.Subtract(timerBreak).TotalMilliseconds < 100
+            If doAgroKick Then
+                doAgroKick = False
+                timerSinceLastKick = Now
+                fwSpeed += agroKickSpeedInc
+            End If
+            If breaking Then fwSpeed *= 0.9
+            fwSpeed = Math.Min(fwSpeed, maxSpeed)
+            setVelocity(fwDir * fwSpeed + Vector3.WorldUp * tmpSkateVelocity.Z)
+            avoidPedsTick()
+
+            If bStartWheelsSound AndAlso Math.Abs(fwSpeed) > 1 Then
+                bStartWheelsSound = False
+                soundID = SomeNativeCalls.getSoundID()
+                SomeNativeCalls.playSoundFromObject("skate_wheels_roll", mySkate, soundID)
+            End If
+        End Sub
+        ''' <summary>
+        ''' Plays the chosen trick's board and rider animations at their speeds. A grab trick holds
+        ''' its pose between grabStart and grabEnd while the grab key is held. Other tricks end at
+        ''' their finish time; grind tricks end with the grind.
+        ''' </summary>
+        Private Sub trickTick()
+            If actualTrick Is Nothing Then Exit Sub
+            If actualTrick.bGrind AndAlso lastAnimPed <> actualTrick.pedAnim Then skateAnimToplay = actualTrick.skateAnim
+            If skateAnimToplay <> "" Then
+                myNative.securePlayObjAnim(mySkate, animSet, skateAnimToplay, 8, actualTrick.skatePlaybackspeed, actualTrick.bGrind, 0)
+                boy.Animation.Play(animSet, actualTrick.pedAnim, 8, AnimationFlags.Unknown01)
+                myNative.setAnimSpeed(boy, animSet.Name, actualTrick.pedAnim, actualTrick.pplaybackSpeed)
+                lastAnim = skateAnimToplay
+                lastAnimPed = actualTrick.pedAnim
+                skateAnimToplay = ""
+            End If
+            Dim t As Double = trickTime()
+            If actualTrick.grabTrick Then
+                grabTrick_Holding = Now.Subtract(timerHoldTrick).TotalMilliseconds < 100
+                grabTrickAnimCoef = If(grabTrick_Holding AndAlso t >= actualTrick.grabStart AndAlso t < actualTrick.grabEnd, 0, 1)
+                myNative.setAnimSpeed(boy, animSet.Name, actualTrick.pedAnim, actualTrick.pplaybackSpeed * grabTrickAnimCoef)
+                myNative.setObjAnimSpeed(mySkate, animSet, lastAnim, actualTrick.skatePlaybackspeed * grabTrickAnimCoef)
+            End If
+            If actualTrick.bGrind = False AndAlso t >= actualTrick.finishTime Then endTrick()
+        End Sub
+        ''' <summary>
+        ''' Back to riding: no trick, and the board's rolling animation.
+        ''' </summary>
+        Private Sub endTrick()
+            If actualTrick Is Nothing Then Exit Sub
+            actualTrick = Nothing
+            lastAnimPed = ""
+            lastAnim = "idle_move"
+            myNative.securePlayObjAnim(mySkate, animSet, "idle_move", 8, 1, True, 0)
+        End Sub
     End Class
 
     Private Class TGrindLocation

@@ -357,11 +357,6 @@ Call mciSendString(("seek " & Me.sAlias & " to start"), 0, 0, 0)
 #End Region
 
 #Region "mouse"
-    Public Enum TMouseWheelState
-        scrollUp
-        scrollDown
-        none
-    End Enum
 #End Region
 
 #Region "weapon data"

@@ -67,6 +67,9 @@ Partial Public Class SomeNativeCalls
         wheelUpDown
         wheelDownDown
         released
+        scrollUp
+        scrollDown
+        none
     End Enum
 
     Public radarPos As Vector3
@@ -95,13 +98,13 @@ Partial Public Class SomeNativeCalls
     Public enPasW As String = ""
     Public enSalW As String = ""
 
-    Public Structure TWeaponsCfg
+    Partial Public Class TWeaponsCfg
         Public gunHash As Integer
         Public ammoHash As Integer
         Public isDroppedCol As Boolean
         Public limit As Integer
         Public deleteOnLimitHit As Boolean
-    End Structure
+    End Class
 
     Public weaponsConfig As List(Of TWeaponsCfg) = New List(Of TWeaponsCfg)
 
@@ -249,7 +252,7 @@ Partial Public Class SomeNativeCalls
         Return False
     End Function
 
-    Class TDrawTextWithEffect
+    Partial Class TDrawTextWithEffect
         Public Text As String = ""
         Public startColorEff As System.Drawing.Color
         Public cyclesLeft As Integer
