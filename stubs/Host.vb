@@ -58,7 +58,6 @@ Namespace GTA
                 a()
             Catch ex As Exception
                 Out(s.Name & ": " & ex.GetType().Name & ": " & ex.Message)
-                Out(ex.StackTrace)
             End Try
         End Sub
 

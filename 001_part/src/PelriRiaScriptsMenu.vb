@@ -263,7 +263,7 @@ Partial Public Class PelriRiaScriptsMenu : Inherits Script
 
     Private Sub console_CMD(ByVal sender As Object, ByVal e As ConsoleEventArgs) Handles MyBase.ConsoleCommand
         If (e.Command = "?") Then
-            Game.Console.Print("jmenu - Show PelriRia scripts menu")
+            Game.Console.Print(sConsoleCmd & " - Show PelriRia scripts menu")
             Game.Console.Print("nln - Set noLongerNeeded for all entities")
             Game.Console.Print("loadenv - Call LoadEnvironmentNow for player position")
             Game.Console.Print("tel - Teleport")
@@ -389,7 +389,7 @@ Partial Public Class PelriRiaScriptsMenu : Inherits Script
         End If
 
         ' Only this command ignores case. The others must match exactly.
-        If (e.Command.ToLower() = "jmenu") AndAlso Not (mMenu.bMenuON) Then
+        If (e.Command.ToLower() = sConsoleCmd.ToLower()) AndAlso Not (mMenu.bMenuON) Then
             ' Hidding other menu if necessary and showing new menu
             gunzMenu.Hide()
             mMenu.Show()
