@@ -183,6 +183,7 @@ Namespace GTA
     Public Class Ped
         Inherits HandleObject
         Friend vehicle As Vehicle
+        Friend animGroup As String = "move_player"
         Public Property isRagdoll As Boolean
         Public Property WantedByPolice As Boolean
         Public Property PreventRagdoll As Boolean
@@ -506,14 +507,17 @@ Namespace GTA
                 Rotation = New Vector3(Rotation.X, Rotation.Y, value)
             End Set
         End Property
+        ''' <summary>An active script camera is the game's current camera.</summary>
         Public Sub Activate()
             isActive = True
+            Game.activeCam = Me
         End Sub
         Public Sub Deactivate()
             isActive = False
+            If Game.activeCam Is Me Then Game.activeCam = Nothing
         End Sub
         Public Sub Delete()
-            isActive = False
+            Deactivate()
         End Sub
         Public Sub LookAt(ByVal target As Vector3)
             Direction = target - Position

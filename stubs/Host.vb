@@ -58,6 +58,7 @@ Namespace GTA
                 a()
             Catch ex As Exception
                 Out(s.Name & ": " & ex.GetType().Name & ": " & ex.Message)
+                If Environment.GetEnvironmentVariable("HOST_TRACE") IsNot Nothing Then Out(ex.StackTrace)
             End Try
         End Sub
 
@@ -112,7 +113,10 @@ Namespace GTA
                     Case "spawn"
                         Dim p As New Vector3(CSng(w(3)), CSng(w(4)), CSng(w(5)))
                         Select Case w(1).ToLower()
-                            Case "ped" : World.CreatePed(w(2), p + New Vector3(0, 0, 0.9F))
+                            Case "ped"
+                                ' the stand-in's one rule for ped kinds: a model named ..cop.. is a cop
+                                Dim ped As Ped = World.CreatePed(w(2), p + New Vector3(0, 0, 0.9F))
+                                If w(2).ToLower().Contains("cop") Then ped.PedType = PedType.Cop
                             Case "vehicle" : World.CreateVehicle(w(2), p)
                             Case Else : World.CreateObject(w(2), p)
                         End Select
@@ -156,9 +160,10 @@ Namespace GTA
             Dim r As New List(Of String)
             For Each e As HandleObject In World.entities
                 Dim s As String = "#" & e.Handle & " " & e.ToString() & " at " & e.Position.ToString() & " health " & e.Health
-                If e Is World.player.Character Then s &= " (player)"
+                If e Is World.player.Character Then s &= " (player" & If(World.player.wanted > 0, ", wanted " & World.player.wanted, "") & ")"
                 If e.attachedTo IsNot Nothing Then s &= " attached to " & e.AttachChain()
                 If Not e.Visible Then s &= " (hidden)"
+                If TypeOf e Is Ped AndAlso DirectCast(e, Ped).isRagdoll Then s &= " (ragdoll)"
                 r.Add(s)
             Next
             Return r

@@ -202,8 +202,9 @@ Namespace GTA
             End Get
         End Property
 
+        ''' <summary>The stand-in has no model data: every model is a box 2 wide, 0.6 deep, 0.5 high.</summary>
         Public Function GetDimensions() As Vector3
-            Return New Vector3(0.5, 0.5, 0.5)
+            Return New Vector3(2, 0.6F, 0.5F)
         End Function
 
         Public Overrides Function ToString() As String

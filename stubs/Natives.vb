@@ -57,6 +57,7 @@ Namespace GTA
             For Each n As String In {"HAS_MODEL_LOADED", "HAVE_ANIMS_LOADED", "HAS_SCRIPT_LOADED", "IS_MODEL_IN_CDIMAGE", "HAS_COLLISION_FOR_MODEL_LOADED", "HAS_CHAR_ANIM_FINISHED_", "IS_SCREEN_FADED_IN"}
                 Add(n, Function(a) True)
             Next
+            Add("IS_NETWORK_SESSION", Function(a) Game.NetworkSession)
             Add("GET_GAME_VIEWPORT_ID", Sub(a) SetOut(a, 0, 1))
             Add("LOAD_TXD", Function(a) 1)
             Add("GET_TEXTURE", Function(a) 1)
@@ -118,6 +119,9 @@ Namespace GTA
 
             Add("IS_OBJECT_PLAYING_ANIM", Function(a) World.IsPlayingAnim(Ent(Of HandleObject)(a, 0), CStr(a(2)), CStr(a(1))))
             Add("SET_OBJECT_INITIAL_ROTATION_VELOCITY", Sub(a) Ent(Of HandleObject)(a, 0).angVel = New Vector3(CSng(Helper.RadianToDegree(Num(a, 1))), CSng(Helper.RadianToDegree(Num(a, 2))), CSng(Helper.RadianToDegree(Num(a, 3)))))
+
+            Add("SET_ANIM_GROUP_FOR_CHAR", Sub(a) Ent(Of Ped)(a, 0).animGroup = CStr(a(1)))
+            Add("GET_ANIM_GROUP_FROM_CHAR", Function(a) Ent(Of Ped)(a, 0).animGroup)
 
             ' weapons
             Add("IS_CHAR_ARMED", Function(a) Ent(Of Ped)(a, 0).Weapons.CurrentType <> Weapon.Unarmed)

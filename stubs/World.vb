@@ -31,6 +31,8 @@ Namespace GTA
         Public Shared Sub Reset()
             entities.Clear()
             released.Clear()
+            Game.activeCam = Nothing
+            Game.NetworkSession = False
             player = New Player(New Ped(New Model("player"), New Vector3(0, 0, 0.9F)))
             lastStep = Clock
         End Sub
@@ -52,6 +54,11 @@ Namespace GTA
 
         ''' <summary>Moves everything by the real time gone since the last step.</summary>
         Public Shared Sub [Step]()
+            ' the game removes what no script needs any more, but never the player
+            For Each e As HandleObject In released
+                If e IsNot player.Character Then e.Delete()
+            Next
+            released.Clear()
             Dim now As Double = Clock
             Dim dt As Single = CSng(System.Math.Min(0.1, now - lastStep))
             lastStep = now
@@ -180,6 +187,9 @@ Namespace GTA
         Private Shared ReadOnly con As New GameConsole()
         Private Shared ReadOnly cam As New Camera()
         Friend Shared pressed As New HashSet(Of Keys)
+        Friend Shared activeCam As Camera
+        ''' <summary>For IS_NETWORK_SESSION: a test may set it; the host never does.</summary>
+        Public Shared Property NetworkSession As Boolean
         Public Shared Property TimeScale As Single = 1
         Public Shared ReadOnly Property Console As GameConsole
             Get
@@ -194,6 +204,7 @@ Namespace GTA
         ''' <summary>The game camera looks from 5 units behind and 2 above the player, forward.</summary>
         Public Shared ReadOnly Property CurrentCamera As Camera
             Get
+                If activeCam IsNot Nothing Then Return activeCam
                 If Not cam.isActive AndAlso World.player IsNot Nothing Then
                     Dim p As Ped = World.player.Character
                     cam.Position = p.Position - p.Direction * 5 + New Vector3(0, 0, 2)

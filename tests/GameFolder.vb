@@ -24,6 +24,21 @@ Public Class GameFolder
         previous = Environment.CurrentDirectory
         Environment.CurrentDirectory = Path
         Host.Start()
+        ResetShared(part)
+    End Sub
+
+    ''' <summary>The game loads scripts anew each start: the part's Shared fields go back to their
+    ''' first values (cleared, then the type initializers run again).</summary>
+    Private Shared Sub ResetShared(ByVal part As Assembly)
+        For Each t As Type In part.GetTypes()
+            If t.ContainsGenericParameters Then Continue For
+            For Each f As FieldInfo In t.GetFields(BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.DeclaredOnly)
+                If Not f.IsLiteral Then f.SetValue(Nothing, If(f.FieldType.IsValueType, Activator.CreateInstance(f.FieldType), Nothing))
+            Next
+        Next
+        For Each t As Type In part.GetTypes()
+            If t.TypeInitializer IsNot Nothing AndAlso Not t.ContainsGenericParameters Then t.TypeInitializer.Invoke(Nothing, Nothing)
+        Next
     End Sub
 
     ''' <summary>Creates the assembly's scripts as the host does.</summary>

@@ -2752,6 +2752,7 @@ Public Class SkateIV
         If e.Command = "?" Then
             Game.Console.Print(scriptCommandLine & " - Show " & scriptDisplayName & " menu")
         End If
+        If e.Command.ToLower() = scriptCommandLine.ToLower() Then showMenu()
     End Sub
     ''' <summary>
     ''' Runs once, at least 300 ms after the script is created. It sets bModLoaded only on success,

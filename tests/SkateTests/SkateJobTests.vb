@@ -30,20 +30,54 @@ Public Class SkateJobTests
         End Using
     End Sub
 
+    ''' <summary>Gets on the board through the skate action menu's first item.</summary>
+    Private Shared Sub Ride(ByVal g As GameFolder)
+        g.Run("hold K", "tick 20", "release K", "tick 50")
+    End Sub
+
+    Private Shared Sub TickUntil(ByVal g As GameFolder, ByVal condition As Func(Of Boolean), ByVal maxTicks As Integer)
+        For i As Integer = 1 To maxTicks
+            If condition() Then Exit Sub
+            g.Run("tick 1")
+        Next
+    End Sub
+
     <Fact>
-    Public Sub RidingKickMovesTheBoardAndAnOllieLiftsItAndLands()
+    Public Sub RidingKickBrakeTurnOllieAndLanding()
         Using g As GameFolder = Started()
-            g.Run("hold K", "tick 20", "release K", "tick 50")
+            Ride(g)
             Dim player As Ped = Game.LocalPlayer.Character
             Assert.True(player.isAttachedSomewhere)
             Dim y0 As Single = Board().Position.Y
             g.Run("key W", "tick 30")
             Assert.True(Board().Position.Y - y0 > 0.5, "the kick moves the board forward")
+            Dim fast As Single = Board().Velocity.Length()
+            g.Run("hold S", "tick 20", "release S")
+            Assert.True(Board().Velocity.Length() < fast * 0.5, "braking slows the board")
+            Dim h As Single = Board().Heading
+            g.Run("hold A", "tick 20", "release A")
+            Assert.True(SomeNativeCalls.headingDiff(Board().Heading, h) > 5, "A turns the board left")
             g.Run("hold Space", "tick 20", "release Space", "tick 20")
             Assert.True(Board().Position.Z > 0.5, "the ollie lifts the board")
             g.Run("tick 200")
             Assert.Equal(0, Board().Position.Z)
             Assert.True(player.isAttachedSomewhere, "landed on the board")
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RidingIntoAPedKnocksItOverAndAHeldGrabCrashesOnLanding()
+        Using g As GameFolder = Started()
+            Ride(g)
+            g.Run("key W", "tick 120", "key W")
+            Dim y As Single = Board().Position.Y
+            g.Run("spawn ped m_y_ped 0 " & CStr(y + 6) & " 0")
+            Dim ped As Ped = World.GetAllPeds().Last()
+            TickUntil(g, Function() ped.isRagdoll, 300)
+            Assert.True(ped.isRagdoll, "the ped is knocked over")
+            g.Run("hold Space", "tick 10", "release Space", "tick 10", "hold NumPad6", "tick 300", "release NumPad6")
+            Assert.False(Game.LocalPlayer.Character.isAttachedSomewhere, "landing a grab that is still held is a crash")
+            Assert.True(Game.LocalPlayer.Character.isRagdoll)
         End Using
     End Sub
 
