@@ -9,6 +9,11 @@ Namespace GTA
 
     Public NotInheritable Class Host
         Friend Shared scripts As New List(Of Script)
+
+        ''' <summary>The scripts created, in order.</summary>
+        Public Shared Function LoadedScripts() As List(Of Script)
+            Return New List(Of Script)(scripts)
+        End Function
         ''' <summary>Everything printed, for tests to read.</summary>
         Public Shared ReadOnly Output As New List(Of String)
         Private Shared paused As Integer = 0
@@ -163,6 +168,7 @@ Namespace GTA
                 If e Is World.player.Character Then s &= " (player" & If(World.player.wanted > 0, ", wanted " & World.player.wanted, "") & ")"
                 If e.attachedTo IsNot Nothing Then s &= " attached to " & e.AttachChain()
                 If Not e.Visible Then s &= " (hidden)"
+                If TypeOf e Is Vehicle AndAlso DirectCast(e, Vehicle).windowsSmashed.Count > 0 Then s &= " windows smashed " & String.Join(",", DirectCast(e, Vehicle).windowsSmashed.Distinct())
                 If TypeOf e Is Ped AndAlso DirectCast(e, Ped).isRagdoll Then s &= " (ragdoll)"
                 r.Add(s)
             Next

@@ -41,6 +41,13 @@ Public Class GameFolder
         Next
     End Sub
 
+    ''' <summary>The game started again in the same folder, with the part's scripts.</summary>
+    Public Sub Restart(ByVal part As Assembly)
+        Host.Start()
+        ResetShared(part)
+        Load(part)
+    End Sub
+
     ''' <summary>Creates the assembly's scripts as the host does.</summary>
     Public Sub Load(ByVal part As Assembly)
         Host.LoadScripts(part)

@@ -2217,8 +2217,8 @@ Public Class SkateIV
                         iGrind += 1
                         If iGrind > 100 Then Exit While
                     End While
+                    ' The constructor already listed the rail; initialize drops it with fewer than two points.
                     newGrind.initialize()
-                    grindPointsList.Add(newGrind)
                 End If
             Next
         Catch ex As Exception
