@@ -19,6 +19,9 @@ Namespace GTA
         Friend attachOffset As Vector3
         ''' <summary>Degrees a second, as SET_OBJECT_INITIAL_ROTATION_VELOCITY sets it.</summary>
         Friend angVel As Vector3
+        ''' <summary>Set by the world when the thing lands on the ground while recording is on.</summary>
+        Friend recordCollisions As Boolean
+        Friend hasCollided As Boolean
         Friend anims As New Dictionary(Of String, PlayingAnim)(StringComparer.OrdinalIgnoreCase)
 
         Protected Sub New(ByVal m As Model, ByVal position As Vector3)

@@ -5,26 +5,29 @@ Imports System.Drawing
 Namespace GTA
 
     Public Class Graphics
+        ''' <summary>Texts that text natives drew in the last tick: the game shows them in the next frame.</summary>
+        Friend Shared tickTexts As New List(Of String)
         Friend Shared frameTexts As New List(Of String)
+        Friend Shared inFrame As Boolean
 
         Friend Shared Sub Drawn(ByVal text As String)
-            frameTexts.Add(text)
+            If inFrame Then frameTexts.Add(text) Else tickTexts.Add(text)
         End Sub
 
         Public Sub DrawText(ByVal text As String, ByVal x As Single, ByVal y As Single)
-            Drawn(text)
+            frameTexts.Add(text)
         End Sub
         Public Sub DrawText(ByVal text As String, ByVal x As Single, ByVal y As Single, ByVal c As Color)
-            Drawn(text)
+            frameTexts.Add(text)
         End Sub
         Public Sub DrawText(ByVal text As String, ByVal x As Single, ByVal y As Single, ByVal c As Color, ByVal f As Font)
-            Drawn(text)
+            frameTexts.Add(text)
         End Sub
         Public Sub DrawText(ByVal text As String, ByVal rect As RectangleF, ByVal align As TextAlignment, ByVal c As Color, ByVal f As Font)
-            Drawn(text)
+            frameTexts.Add(text)
         End Sub
         Public Sub DrawText(ByVal text As String, ByVal rect As RectangleF, ByVal align As TextAlignment, ByVal f As Font)
-            Drawn(text)
+            frameTexts.Add(text)
         End Sub
         Public Sub DrawRectangle(ByVal x As Single, ByVal y As Single, ByVal w As Single, ByVal h As Single, ByVal c As Color)
         End Sub

@@ -35,6 +35,7 @@ Namespace GTA
         Public Shared Sub Start()
             scripts.Clear()
             Output.Clear()
+            Graphics.tickTexts.Clear()
             Game.pressed.Clear()
             World.Reset()
         End Sub
@@ -143,6 +144,7 @@ Namespace GTA
             For i As Integer = 1 To n
                 Threading.Thread.Sleep(10)
                 World.Step()
+                Graphics.tickTexts.Clear()
                 For Each s As Script In scripts.ToArray()
                     If s.lastTick < 0 OrElse (World.Clock - s.lastTick) * 1000 >= s.Interval Then
                         s.lastTick = World.Clock
@@ -155,9 +157,11 @@ Namespace GTA
         ''' <summary>One PerFrameDrawing; returns every text drawn in it.</summary>
         Public Shared Function Frame() As List(Of String)
             Graphics.frameTexts.Clear()
+            Graphics.inFrame = True
             Dim e As New GraphicsEventArgs(New Graphics())
             ForEachScript(Sub(s) s.DoDraw(e))
-            Return New List(Of String)(Graphics.frameTexts)
+            Graphics.inFrame = False
+            Return Graphics.tickTexts.Concat(Graphics.frameTexts).ToList()
         End Function
 
         ''' <summary>Every entity, pickup and blip, with model, position, health and what it is attached to.</summary>

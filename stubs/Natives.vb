@@ -7,7 +7,7 @@ Namespace GTA
     Friend Module Natives
         Private ReadOnly table As New Dictionary(Of String, Func(Of System.Object(), System.Object))(StringComparer.OrdinalIgnoreCase)
         Private blipIter As New Queue(Of Blip)
-        Friend scriptsLoaded As Boolean = True
+        Private soundIds As Integer = 0
 
         Function Convert(ByVal v As System.Object, ByVal t As Type) As System.Object
             If v Is Nothing OrElse TypeOf v Is Parameter AndAlso DirectCast(v, Parameter).Value Is Nothing Then
@@ -123,6 +123,18 @@ Namespace GTA
             Add("SET_ANIM_GROUP_FOR_CHAR", Sub(a) Ent(Of Ped)(a, 0).animGroup = CStr(a(1)))
             Add("GET_ANIM_GROUP_FROM_CHAR", Function(a) Ent(Of Ped)(a, 0).animGroup)
 
+            Add("SET_OBJECT_RECORDS_COLLISIONS", Sub(a)
+                                                     Dim e As HandleObject = Ent(Of HandleObject)(a, 0)
+                                                     e.recordCollisions = CBool(a(1))
+                                                     e.hasCollided = False
+                                                 End Sub)
+            Add("HAS_OBJECT_COLLIDED_WITH_ANYTHING", Function(a) Ent(Of HandleObject)(a, 0).hasCollided)
+            Add("DAMAGE_CAR", Sub(a) Ent(Of Vehicle)(a, 0).Health -= CInt(Num(a, 5)))
+            Add("GET_SOUND_ID", Function(a)
+                                    soundIds += 1
+                                    Return soundIds
+                                End Function)
+
             ' weapons
             Add("IS_CHAR_ARMED", Function(a) Ent(Of Ped)(a, 0).Weapons.CurrentType <> Weapon.Unarmed)
             Add("GIVE_DELAYED_WEAPON_TO_CHAR", Sub(a)
@@ -130,7 +142,14 @@ Namespace GTA
                                                    p.Weapons(CType(CInt(a(1)), Weapon)).Ammo = CInt(a(2))
                                                    p.Weapons.CurrentType = CType(CInt(a(1)), Weapon)
                                                End Sub)
-            Add("GET_WEAPONTYPE_MODEL", Sub(a) SetOut(a, 1, New Model(CInt(a(0)))))
+            ' the stand-in's table of weapon models, for the weapons the tests use
+            Add("GET_WEAPONTYPE_MODEL", Sub(a)
+                                            Select Case CType(CInt(a(0)), Weapon)
+                                                Case Weapon.Handgun_Glock : SetOut(a, 1, New Model("w_glock"))
+                                                Case Weapon.Thrown_Grenade : SetOut(a, 1, New Model("w_grenade"))
+                                                Case Else : SetOut(a, 1, New Model(0))
+                                            End Select
+                                        End Sub)
         End Sub
 
         Private Sub SetSpeed(ByVal an As PlayingAnim, ByVal speed As Single)

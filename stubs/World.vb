@@ -71,7 +71,10 @@ Namespace GTA
                         e.Velocity -= New Vector3(0, 0, 9.8F * dt)
                     Else
                         e.pos = New Vector3(e.pos.X, e.pos.Y, g)
-                        If e.Velocity.Z < 0 Then e.Velocity = New Vector3(e.Velocity.X, e.Velocity.Y, 0)
+                        If e.Velocity.Z < 0 Then
+                            e.Velocity = New Vector3(e.Velocity.X, e.Velocity.Y, 0)
+                            If e.recordCollisions Then e.hasCollided = True
+                        End If
                     End If
                 End If
             Next

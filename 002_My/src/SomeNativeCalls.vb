@@ -646,7 +646,7 @@ Partial Public Class SomeNativeCalls
                     actual = desired
                 End If
             Else
-                actual = actual - ((desired - actual) * percCoef)
+                actual = actual - ((actual - desired) * percCoef)
                 If actual < desired Then
                     actual = desired
                 End If
