@@ -65,12 +65,7 @@ Partial Public Class PelriRiaScriptsMenu : Inherits Script
         AdMenu.sPreviewImg = ".\scripts\DALRIREX.png"
         ' If the preview image is missing or unreadable, bDrawTex is set to False and the menu
         ' still builds.
-        Try
-            AdMenu.tex = New Texture(System.IO.File.ReadAllBytes((AdMenu.sPreviewImg)))
-            AdMenu.bDrawTex = True
-        Catch
-            AdMenu.bDrawTex = False
-        End Try
+        loadPreview(AdMenu)
 
         AdMenu.gui = Me.GUID
 
@@ -245,15 +240,22 @@ Partial Public Class PelriRiaScriptsMenu : Inherits Script
         tmpMenuItem.gui = New Guid(CStr(Parameter(0)))
         tmpMenuItem.display_name = CStr(Parameter(1))
         tmpMenuItem.sPreviewImg = CStr(Parameter(2))
-        Try
-            tmpMenuItem.tex = New Texture(System.IO.File.ReadAllBytes((tmpMenuItem.sPreviewImg)))
-            tmpMenuItem.bDrawTex = True
-        Catch
-            tmpMenuItem.bDrawTex = False
-        End Try
+        loadPreview(tmpMenuItem)
         menuItems.Add(tmpMenuItem)
         mMenu.addItem("", tmpMenuItem.display_name, "", "", tmpMenuItem.sPreviewImg, tmpMenuItem)
         Me.SendScriptCommand(tmpMenuItem.gui, "added")
+    End Sub
+
+    ''' <summary>
+    ''' Loads the entry's preview image; bDrawTex tells whether it read.
+    ''' </summary>
+    Private Sub loadPreview(ByVal item As TmenuItems)
+        Try
+            item.tex = New Texture(System.IO.File.ReadAllBytes((item.sPreviewImg)))
+            item.bDrawTex = True
+        Catch
+            item.bDrawTex = False
+        End Try
     End Sub
 
     Private Sub general_tick(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Tick

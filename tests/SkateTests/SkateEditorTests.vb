@@ -2,12 +2,6 @@ Imports GTA
 
 Public Class SkateEditorTests
 
-    Private Shared ReadOnly Part As Reflection.Assembly = GetType(SkateIV).Assembly
-
-    Private Shared Function Texts(ByVal g As GameFolder) As List(Of String)
-        Return g.Run("frame").Select(Function(l) l.Trim()).ToList()
-    End Function
-
     ''' <summary>The grind editor's find mode, from the main menu.</summary>
     Private Shared Sub FindMode(ByVal g As GameFolder)
         g.Run("tick 40", "console SkateIV", "key Down", "key Down", "key Down", "key Enter", "tick 5")

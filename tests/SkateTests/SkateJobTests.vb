@@ -2,20 +2,6 @@ Imports GTA
 
 Public Class SkateJobTests
 
-    Private Shared ReadOnly Part As Reflection.Assembly = GetType(SkateIV).Assembly
-
-    ''' <summary>A started skate script in a new game folder.</summary>
-    Private Shared Function Started() As GameFolder
-        Dim g As New GameFolder(Part)
-        g.Load(Part)
-        g.Run("tick 40")
-        Return g
-    End Function
-
-    Private Shared Function Board() As GTA.Object
-        Return World.GetAllObjects().First(Function(o) o.Model.ToString().StartsWith("skate_") AndAlso Not o.isAttachedSomewhere)
-    End Function
-
     <Fact>
     Public Sub StartLoadsSettingsSoundsAndPrintsTheBanner()
         Using g As GameFolder = Started()
@@ -28,18 +14,6 @@ Public Class SkateJobTests
             Next
             Assert.Contains("skate_1, null", g.ReadFile("pc/data/maps/props/commercial/clothes.ide"))
         End Using
-    End Sub
-
-    ''' <summary>Gets on the board through the skate action menu's first item.</summary>
-    Private Shared Sub Ride(ByVal g As GameFolder)
-        g.Run("hold K", "tick 20", "release K", "tick 50")
-    End Sub
-
-    Private Shared Sub TickUntil(ByVal g As GameFolder, ByVal condition As Func(Of Boolean), ByVal maxTicks As Integer)
-        For i As Integer = 1 To maxTicks
-            If condition() Then Exit Sub
-            g.Run("tick 1")
-        Next
     End Sub
 
     <Fact>

@@ -2,15 +2,6 @@ Imports GTA
 
 Public Class SkateMenuTests
 
-    Private Shared ReadOnly Part As Reflection.Assembly = GetType(SkateIV).Assembly
-
-    Private Shared Function Started() As GameFolder
-        Dim g As New GameFolder(Part)
-        g.Load(Part)
-        g.Run("tick 40")
-        Return g
-    End Function
-
     ''' <summary>Holds the toggle key, moves down n items, lets go.</summary>
     Private Shared Sub ActionMenu(ByVal g As GameFolder, ByVal down As Integer)
         g.Run("hold K", "tick 5")

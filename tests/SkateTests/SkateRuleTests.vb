@@ -3,16 +3,6 @@ Imports GTA
 
 Public Class SkateRuleTests
 
-    Private Shared ReadOnly Part As Reflection.Assembly = GetType(SkateIV).Assembly
-
-    Private Shared Function Riding() As GameFolder
-        Dim g As New GameFolder(Part)
-        File.WriteAllText(IO.Path.Combine(g.Path, "scripts", "SkateIV.ini"), "[general]" & vbLf & "bShowTrickNames=1" & vbLf)
-        g.Load(Part)
-        g.Run("tick 40", "hold K", "tick 20", "release K", "tick 50")
-        Return g
-    End Function
-
     <Theory>
     <InlineData("D W", "360 Kickflip")>
     <InlineData("A S", "Varial Heelflip")>
@@ -24,7 +14,7 @@ Public Class SkateRuleTests
                 g.Run("key " & k)
             Next
             g.Run("hold NumPad4", "tick 2", "release NumPad4")
-            Assert.Contains(trick, g.Run("frame").Select(Function(l) l.Trim()))
+            Assert.Contains(trick, Texts(g))
         End Using
     End Sub
 
@@ -32,7 +22,7 @@ Public Class SkateRuleTests
     Public Sub ClicksAreForgottenAfter600ms()
         Using g As GameFolder = Riding()
             g.Run("key A", "tick 75", "hold NumPad4", "tick 2", "release NumPad4")
-            Assert.Contains("Flip", g.Run("frame").Select(Function(l) l.Trim()))
+            Assert.Contains("Flip", Texts(g))
         End Using
     End Sub
 
