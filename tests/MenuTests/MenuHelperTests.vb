@@ -4,8 +4,6 @@ Imports GTA
 ''' <summary>The helpers that only the menu part carries, and the classes both parts compile from one file.</summary>
 Public Class MenuHelperTests
 
-    Private Shared ReadOnly Part As Reflection.Assembly = GetType(PelriRiaScriptsMenu).Assembly
-
     <Fact>
     Public Sub SettingsIniWritesMissingKeysOnceAndKeepsStoredValues()
         Using g As New GameFolder(Part)

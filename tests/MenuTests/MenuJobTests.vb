@@ -2,12 +2,9 @@ Imports GTA
 
 Public Class MenuJobTests
 
-    Private Shared ReadOnly Part As Reflection.Assembly = GetType(PelriRiaScriptsMenu).Assembly
-
     <Fact>
     Public Sub StartWritesHashFileAndDefaultsAndBuildsBothMenus()
-        Using g As New GameFolder(Part)
-            g.Load(Part)
+        Using g As GameFolder = Started()
             Dim hashes = Directory.GetFiles(IO.Path.Combine(g.Path, "scripts", "Mods.HashList"))
             Assert.Single(hashes)
             Assert.StartsWith("PelriRiaScriptsMenu.net: ", File.ReadAllText(hashes(0)))
@@ -22,9 +19,7 @@ Public Class MenuJobTests
 
     <Fact>
     Public Sub ConfiguredKeyShowsAndHidesTheMenu()
-        Using g As New GameFolder(Part)
-            File.WriteAllText(IO.Path.Combine(g.Path, "scripts", "PelriRiaScriptsMenu.ini"), "[general]" & vbLf & "show_menu=F5" & vbLf)
-            g.Load(Part)
+        Using g As GameFolder = Started("[general]" & vbLf & "show_menu=F5" & vbLf)
             Assert.Empty(g.Run("key Insert", "frame"))
             Assert.Contains("PelriRia Mods menu v1.3", g.Run("key F5", "frame"))
             Assert.Empty(g.Run("key F5", "frame"))
@@ -48,15 +43,6 @@ Public Class FakeMod
 End Class
 
 Public Class MenuCommandTests
-
-    Private Shared ReadOnly Part As Reflection.Assembly = GetType(PelriRiaScriptsMenu).Assembly
-
-    Private Shared Function Started(Optional ByVal ini As String = Nothing) As GameFolder
-        Dim g As New GameFolder(Part)
-        If ini IsNot Nothing Then File.WriteAllText(IO.Path.Combine(g.Path, "scripts", "PelriRiaScriptsMenu.ini"), ini)
-        g.Load(Part)
-        Return g
-    End Function
 
     <Fact>
     Public Sub AddListsTheModAnswersAddedAndEnterSendsMenu()
