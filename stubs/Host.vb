@@ -16,7 +16,8 @@ Namespace GTA
         End Function
         ''' <summary>Everything printed, for tests to read.</summary>
         Public Shared ReadOnly Output As New List(Of String)
-        Private Shared paused As Integer = 0
+        ''' <summary>Script commands sent and not yet delivered.</summary>
+        Friend Shared ReadOnly queued As New Queue(Of Action)
 
         Public Shared Sub Main(ByVal args() As String)
             Start()
@@ -34,6 +35,7 @@ Namespace GTA
         ''' <summary>A new world with no scripts.</summary>
         Public Shared Sub Start()
             scripts.Clear()
+            queued.Clear()
             Output.Clear()
             Graphics.tickTexts.Clear()
             Game.pressed.Clear()
@@ -68,8 +70,17 @@ Namespace GTA
             End Try
         End Sub
 
-        ''' <summary>A script's Wait: real time goes by and the world moves, other scripts wait.</summary>
+        ''' <summary>Runs every queued script command, and those that they send.</summary>
+        Friend Shared Sub Deliver()
+            While queued.Count > 0
+                queued.Dequeue()()
+            End While
+        End Sub
+
+        ''' <summary>A script's Wait: the commands sent are delivered, real time goes by and the world
+        ''' moves, other scripts wait.</summary>
         Public Shared Sub Pause(ByVal ms As Integer)
+            Deliver()
             Dim until As Double = World.Clock + ms / 1000.0
             Do
                 Threading.Thread.Sleep(System.Math.Max(0, System.Math.Min(10, CInt((until - World.Clock) * 1000))))
@@ -85,6 +96,7 @@ Namespace GTA
             For Each s As Script In scripts.ToArray()
                 Guard(s, Sub() a(s))
             Next
+            Deliver()
         End Sub
 
         ''' <summary>One host command, as typed on standard input.</summary>
@@ -151,6 +163,7 @@ Namespace GTA
                         Guard(s, AddressOf s.DoTick)
                     End If
                 Next
+                Deliver()
             Next
         End Sub
 

@@ -238,10 +238,9 @@ Namespace GTA
             Dim r As Double = DegreeToRadian(heading)
             Return New Vector3(CSng(-System.Math.Sin(r)), CSng(System.Math.Cos(r)), 0)
         End Function
+        ''' <summary>-180 to 180.</summary>
         Public Shared Function DirectionToHeading(ByVal dir As Vector3) As Single
-            Dim h As Double = RadianToDegree(System.Math.Atan2(-dir.X, dir.Y))
-            If h < 0 Then h += 360
-            Return CSng(h)
+            Return CSng(RadianToDegree(System.Math.Atan2(-dir.X, dir.Y)))
         End Function
         ''' <summary>X is the pitch, Z the heading, in degrees.</summary>
         Public Shared Function RotationToDirection(ByVal rot As Vector3) As Vector3

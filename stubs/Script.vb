@@ -67,13 +67,16 @@ Namespace GTA
             commands(command) = handler
         End Sub
 
+        ''' <summary>Queued: the host delivers it when the sender waits or the event has reached every script.</summary>
         Public Sub SendScriptCommand(ByVal target As Guid, ByVal command As String, ByVal ParamArray args() As System.Object)
-            For Each s As Script In Host.scripts.ToArray()
-                Dim h As ScriptCommandDelegate = Nothing
-                If s.GUID = target AndAlso s.commands.TryGetValue(command, h) Then
-                    Host.Guard(s, Sub() h(Me, New ObjectCollection(args)))
-                End If
-            Next
+            Host.queued.Enqueue(Sub()
+                                    For Each s As Script In Host.scripts.ToArray()
+                                        Dim h As ScriptCommandDelegate = Nothing
+                                        If s.GUID = target AndAlso s.commands.TryGetValue(command, h) Then
+                                            Host.Guard(s, Sub() h(Me, New ObjectCollection(args)))
+                                        End If
+                                    Next
+                                End Sub)
         End Sub
         Public Sub SendScriptCommand(ByVal target As String, ByVal command As String, ByVal ParamArray args() As System.Object)
             SendScriptCommand(New Guid(target), command, args)

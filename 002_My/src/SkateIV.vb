@@ -1563,7 +1563,7 @@ Public Class SkateIV
                 mMenu.Show()
             End If
         ElseIf mMenu.bMenuON Then
-            If mMenu.keydown(key) AndAlso Now.Subtract(timerMainMenuShown).TotalMilliseconds > 100 Then
+            If mMenu.keydown(key) Then
                 If mMenu.actualItem.name = "close" Then
                     mMenu.Hide()
                 ElseIf mMenu.actualItem.name = "skatemenu" Then
@@ -3087,11 +3087,7 @@ Public Class SkateIV
     End Sub
     Private Sub mainMenuShow(sender As GTA.Script, Parameter As GTA.ObjectCollection)
         showMenu()
-        ' The Enter that made the mods menu send "menu" reaches this script too. It must not pick
-        ' an item of the menu it opened.
-        timerMainMenuShown = Now
     End Sub
-    Private timerMainMenuShown As Date = Now
     Private Sub mainMenuClose(sender As GTA.Script, Parameter As GTA.ObjectCollection)
         mMenu.Hide()
         mTrickList.Hide()
