@@ -125,7 +125,7 @@ Public Class HelperTests
             Assert.Equal(100, far.Health)
             Assert.Equal(100, Game.LocalPlayer.Character.Health)
             Assert.True(World.GetAllVehicles()(0).Health < 1000)
-            Assert.Contains("windows smashed 0", Host.List().Single(Function(l) l.Contains("banshee")))
+            Assert.Contains("windows smashed 0,1,2,3,4", Host.List().Single(Function(l) l.Contains("banshee")))
         End Using
     End Sub
 

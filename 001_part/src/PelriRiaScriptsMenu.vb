@@ -395,6 +395,8 @@ Partial Public Class PelriRiaScriptsMenu : Inherits Script
             ' Hidding other menu if necessary and showing new menu
             gunzMenu.Hide()
             mMenu.Show()
+            confirmControl = 0
+            AdMenu.bDrawTex = True
         End If
     End Sub
 

@@ -52,7 +52,7 @@ Partial Public Class SomeNativeCalls
                         dir = Vector3.Normalize(thisVeh.Position + Vector3.WorldUp - pos)
                         thisVeh.ApplyForce(dir * impact, dir * 0.5)
                         For i As Short = 0 To 4
-                            Native.Function.Call("SMASH_CAR_WINDOW", thisVeh, 0)
+                            Native.Function.Call("SMASH_CAR_WINDOW", thisVeh, CInt(i))
                         Next
                         ' With impact 6 this passes 300 and 600 times damageMulti.
                         Native.Function.Call("damage_car", thisVeh, pos.X, pos.Y, pos.Z, 50 * impact, impact * 100 * damageMulti)

@@ -1319,11 +1319,14 @@ Public Class SkateIV
             avgZVel += (tmpSkateVelocity.Z - avgZVel) * 0.5
 
             ' The ollie charges while its key is held (chargeOllie stamps timerOllieDown) and fires
-            ' on release, higher the longer it was charged, up to one second.
+            ' on release, higher the longer it was charged, up to one second. It fires only from the
+            ' ground or a grind: a charge whose board has left the ground (a flip popped it) is dropped.
             Dim bOllieKeyDown As Boolean = Now.Subtract(timerOllieDown).TotalMilliseconds < 100
             If bOllieKeyDown AndAlso bChargingOllie = False AndAlso (wasInAir = False OrElse performingGrind) Then
                 bChargingOllie = True
                 timerChargingOllie = Now
+            ElseIf bChargingOllie AndAlso wasInAir AndAlso performingGrind = False Then
+                bChargingOllie = False
             ElseIf bOllieKeyDown = False AndAlso bChargingOllie Then
                 Dim charge As Double = Math.Min(1, Now.Subtract(timerChargingOllie).TotalMilliseconds / 1000)
                 stopGrind()
@@ -1382,7 +1385,7 @@ Public Class SkateIV
             If actualTrick Is Nothing Then Exit Sub
             If actualTrick.bGrind AndAlso lastAnimPed <> actualTrick.pedAnim Then skateAnimToplay = actualTrick.skateAnim
             If skateAnimToplay <> "" Then
-                myNative.securePlayObjAnim(mySkate, animSet, skateAnimToplay, 8, actualTrick.skatePlaybackspeed, actualTrick.bGrind, 0)
+                myNative.securePlayObjAnim(mySkate, animSet, skateAnimToplay, 8, actualTrick.skatePlaybackspeed, actualTrick.bGrind)
                 boy.Animation.Play(animSet, actualTrick.pedAnim, 8, AnimationFlags.Unknown01)
                 myNative.setAnimSpeed(boy, animSet.Name, actualTrick.pedAnim, actualTrick.pplaybackSpeed)
                 lastAnim = skateAnimToplay
@@ -2168,8 +2171,10 @@ Public Class SkateIV
             clearGrindBlips()
             ' A rail without a name gets a random number from 1000 to 2000, then the zone name of
             ' its first point as a prefix. This becomes the file name.
-            If editGrind_tmpGrind.name = "" Then editGrind_tmpGrind.name = TRandom.Next(1000, 2001)
-            editGrind_tmpGrind.name = World.GetZoneName(editGrind_tmpGrind.positionsListOriginal(0)) & "_" & editGrind_tmpGrind.name
+            If editGrind_tmpGrind.name = "" Then
+                editGrind_tmpGrind.name = TRandom.Next(1000, 2001)
+                editGrind_tmpGrind.name = World.GetZoneName(editGrind_tmpGrind.positionsListOriginal(0)) & "_" & editGrind_tmpGrind.name
+            End If
             Dim path As String = modFolder & SomeNativeCalls.correctFileName(editGrind_tmpGrind.name) & "_grind.ini"
             ' The old file is deleted first because points are written one key at a time. A
             ' shorter list would otherwise leave stale point_N keys that load back in.
@@ -2850,7 +2855,6 @@ Public Class SkateIV
             mTrickList.addItem("", "FS Shuv-it: mForward + " & hkFlipTrick.ToString, "", "", "", Nothing)
             mTrickList.addItem("", "Shuv-it: mBackward + " & hkFlipTrick.ToString, "", "", "", Nothing)
             mTrickList.addItem("", "Varial Heelflip: mLeft + mBackward + " & hkFlipTrick.ToString, "", "", "", Nothing)
-            mTrickList.addItem("", "Inward Heelflip: mLeft + mForward + " & hkFlipTrick.ToString, "", "", "", Nothing)
             mTrickList.addItem("", "Inward Heelflip: mLeft + mForward + " & hkFlipTrick.ToString, "", "", "", Nothing)
             mTrickList.addItem("", "Varial kickflip: mRight + mBackward + " & hkFlipTrick.ToString, "", "", "", Nothing)
             mTrickList.addItem("", "360 kickflip: mRight + mForward + " & hkFlipTrick.ToString, "", "", "", Nothing)

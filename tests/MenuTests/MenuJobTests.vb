@@ -66,6 +66,8 @@ Public Class MenuCommandTests
             Dim disarmed = g.Run("key Down", "key Up", "key Enter")
             Assert.DoesNotContain("[screen] Opening web browser...", disarmed)
             Assert.Contains("[screen] This action will minimize the game and open the web browser. Proceed?", disarmed)
+            Dim reopened = g.Run("key Insert", "console jmenu", "key Enter")
+            Assert.DoesNotContain("[screen] Opening web browser...", reopened)
             Assert.Contains("[screen] Opening web browser...", g.Run("key Enter"))
             Assert.Empty(g.Run("frame"))
         End Using

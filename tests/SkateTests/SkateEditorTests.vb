@@ -38,6 +38,13 @@ Public Class SkateEditorTests
             g.Run("key E")
             Assert.Contains("Grind edit mode.", Texts(g))
             Assert.Contains("Edit grind", Texts(g))
+
+            ' the edited rail is saved again in its own file, without the removed point
+            Dim removed As String = ini.Split(ChrW(10)).First(Function(l) l.StartsWith("pos="))
+            g.Run("tick 2", "key RButton", "hold W", "tick 80", "release W", "key LButton", "key Enter")
+            files = Directory.GetFiles(IO.Path.Combine(g.Path, "scripts", "Skate IV"), "*_grind.ini")
+            Assert.Single(files)
+            Assert.DoesNotContain(removed.Trim(), File.ReadAllText(files(0)))
         End Using
     End Sub
 

@@ -80,6 +80,7 @@ Public Class SkateMenuTests
             Assert.Equal("Tricks list", f(0))
             Assert.Contains("Heelflip: mLeft + NumPad4", f)
             Assert.Contains("Crooked: mForward + NumPad7", f)
+            Assert.Single(f.Where(Function(l) l.Contains("Inward Heelflip")))
             Assert.Empty(g.Run("key Back", "key Back", "frame"))
         End Using
     End Sub

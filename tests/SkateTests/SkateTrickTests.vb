@@ -5,9 +5,18 @@ Public Class SkateTrickTests
     <Fact>
     Public Sub FlipTrickByKeyCombinationShowsItsName()
         Using g As GameFolder = Riding()
-            g.Run("key A", "hold NumPad4", "tick 3", "release NumPad4")
+            g.Run("hold Space", "tick 10", "key A", "hold NumPad4", "tick 5", "release NumPad4", "release Space")
             Assert.Contains("Heelflip", Texts(g))
             Assert.True(Board().Position.Z > 0.1, "the flip pops the board")
+            Dim skate As New AnimationSet("skateiv")
+            Dim boardTime As Double = New SomeNativeCalls().getObjAnimCurrentTime(Board(), skate, "flip_heelflip")
+            Assert.True(boardTime > 0.8 * Game.LocalPlayer.Character.Animation.GetCurrentAnimationTime(skate, "ped_flip_heelflip"), "the board flips at the trick's speed")
+            Dim top As Single = 0
+            For i As Integer = 1 To 150
+                g.Run("tick 1")
+                top = Math.Max(top, Board().Position.Z)
+            Next
+            Assert.True(top < 7, "the charged ollie is dropped once the flip has popped the board")
             g.Run("tick 300")
             Assert.True(Game.LocalPlayer.Character.isAttachedSomewhere, "a finished flip lands")
         End Using
