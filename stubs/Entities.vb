@@ -64,12 +64,6 @@ Namespace GTA
             End Get
         End Property
 
-        Public ReadOnly Property Speed As Single
-            Get
-                Return Velocity.Length()
-            End Get
-        End Property
-
         Public Function GetOffsetPosition(ByVal offset As Vector3) As Vector3
             Dim f As Vector3 = Direction
             Dim r As New Vector3(f.Y, -f.X, 0)
@@ -173,11 +167,6 @@ Namespace GTA
         Public Sub New(ByVal name As String)
             Me.Name = name
         End Sub
-        Public ReadOnly Property isLoaded As Boolean
-            Get
-                Return True
-            End Get
-        End Property
         Public Overrides Function ToString() As String
             Return Name
         End Function
@@ -215,21 +204,6 @@ Namespace GTA
         Public ReadOnly Property CurrentVehicle As Vehicle
             Get
                 Return vehicle
-            End Get
-        End Property
-        Public ReadOnly Property isInVehicle As Boolean
-            Get
-                Return vehicle IsNot Nothing
-            End Get
-        End Property
-        Public ReadOnly Property isAlive As Boolean
-            Get
-                Return Health > 0
-            End Get
-        End Property
-        Public ReadOnly Property isDead As Boolean
-            Get
-                Return Health <= 0
             End Get
         End Property
         Public ReadOnly Property Weapons As WeaponCollection
@@ -476,10 +450,6 @@ Namespace GTA
         Public Property Color As BlipColor
         Public Property Name As String = ""
         Public Property Scale As Single = 1
-        Public Property Display As BlipDisplay = BlipDisplay.MapOnly
-        Public Property ShowOnlyWhenNear As Boolean
-        Public Property Friendly As Boolean
-        Public Property RouteActive As Boolean
         Friend Sub New(ByVal pos As Vector3)
             MyBase.New(New Model(0), pos)
             FreezePosition = True
@@ -522,9 +492,6 @@ Namespace GTA
         Public Sub Delete()
             Deactivate()
         End Sub
-        Public Sub LookAt(ByVal target As Vector3)
-            Direction = target - Position
-        End Sub
     End Class
 
     Public Class Player
@@ -553,11 +520,6 @@ Namespace GTA
             Set(ByVal value As Integer)
                 wanted = value
             End Set
-        End Property
-        Public ReadOnly Property Index As Integer
-            Get
-                Return 0
-            End Get
         End Property
     End Class
 

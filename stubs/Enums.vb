@@ -165,7 +165,6 @@ Namespace GTA
 
     Public Enum VehicleSeat
         None = -3
-        AnyPassenger = -2
         Driver = -1
         RightFront = 0
         LeftRear = 1
@@ -173,23 +172,11 @@ Namespace GTA
     End Enum
 
     Public Enum BlipIcon
-        Misc_Destination = 0
         StuntJump = 75
     End Enum
 
     Public Enum BlipColor
         White = 0
-        Red = 1
-        Green = 2
-        Cyan = 3
-        Yellow = 66
-    End Enum
-
-    Public Enum BlipDisplay
-        Hidden = 0
-        ArrowOnly = 1
-        MapOnly = 2
-        ArrowAndMap = 3
     End Enum
 
     Public Enum AnimationFlags
@@ -199,64 +186,48 @@ Namespace GTA
     End Enum
 
     Public Enum Bone
-        Root = 0
         Head = 1205
         LeftHand = 1232
-        RightHand = 1252
     End Enum
 
+    ''' <summary>The scripts pass statistic numbers; an enum needs one member.</summary>
     Public Enum IntegerStatistic
         TimesBusted
-        TimesDied
     End Enum
 
     Public Enum ExplosionType
         [Default] = 0
-        Molotov = 1
         Rocket = 2
-        Grenade = 3
     End Enum
 
     Public Enum GroundType
         Highest
-        Lowest
         Closest
-        NextBelowCurrent
-        NextAboveCurrent
     End Enum
 
     Public Enum PedType
-        Civilian
-        Cop
-        Criminal
+        Cop = 1
     End Enum
 
     Public Enum RelationshipGroup
-        Civillian_Male
-        Bum
+        Bum = 1
         Criminal
         Dealer
         Prostitute
-        Cop
     End Enum
 
     Public Enum FontScaling
         Pixel
-        ScreenUnits
         FontSize
     End Enum
 
     Public Enum FontEffect
-        None
         Shadow
-        Edge
         Outline
     End Enum
 
     Public Enum TextAlignment
-        Left
         Center
-        Right
     End Enum
 
     Public Enum Gender

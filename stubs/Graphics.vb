@@ -14,30 +14,13 @@ Namespace GTA
             If inFrame Then frameTexts.Add(text) Else tickTexts.Add(text)
         End Sub
 
-        Public Sub DrawText(ByVal text As String, ByVal x As Single, ByVal y As Single)
-            frameTexts.Add(text)
-        End Sub
-        Public Sub DrawText(ByVal text As String, ByVal x As Single, ByVal y As Single, ByVal c As Color)
-            frameTexts.Add(text)
-        End Sub
         Public Sub DrawText(ByVal text As String, ByVal x As Single, ByVal y As Single, ByVal c As Color, ByVal f As Font)
             frameTexts.Add(text)
         End Sub
         Public Sub DrawText(ByVal text As String, ByVal rect As RectangleF, ByVal align As TextAlignment, ByVal c As Color, ByVal f As Font)
             frameTexts.Add(text)
         End Sub
-        Public Sub DrawText(ByVal text As String, ByVal rect As RectangleF, ByVal align As TextAlignment, ByVal f As Font)
-            frameTexts.Add(text)
-        End Sub
         Public Sub DrawRectangle(ByVal x As Single, ByVal y As Single, ByVal w As Single, ByVal h As Single, ByVal c As Color)
-        End Sub
-        Public Sub DrawRectangle(ByVal rect As RectangleF, ByVal c As Color)
-        End Sub
-        Public Sub DrawSprite(ByVal tex As Texture, ByVal rect As RectangleF)
-        End Sub
-        Public Sub DrawSprite(ByVal tex As Texture, ByVal x As Single, ByVal y As Single, ByVal w As Single, ByVal h As Single, ByVal rotation As Single)
-        End Sub
-        Public Sub DrawSprite(ByVal tex As Texture, ByVal x As Single, ByVal y As Single, ByVal w As Single, ByVal h As Single, ByVal rotation As Single, ByVal c As Color)
         End Sub
     End Class
 
@@ -47,13 +30,9 @@ Namespace GTA
         Public Property Color As Color = Color.White
         Public Property Effect As FontEffect
         Public Property EffectColor As Color
-        Public Property EffectSize As Integer
         Public Sub New(ByVal height As Single, ByVal scaling As FontScaling)
             Me.Height = height
             Me.Scaling = scaling
-        End Sub
-        Public Sub New(ByVal name As String, ByVal height As Single, ByVal scaling As FontScaling)
-            Me.New(height, scaling)
         End Sub
     End Class
 

@@ -99,10 +99,6 @@ Namespace GTA
             Return a.X * b.X + a.Y * b.Y + a.Z * b.Z
         End Function
 
-        Public Shared Function Cross(ByVal a As Vector3, ByVal b As Vector3) As Vector3
-            Return New Vector3(a.Y * b.Z - a.Z * b.Y, a.Z * b.X - a.X * b.Z, a.X * b.Y - a.Y * b.X)
-        End Function
-
         ''' <summary>A point at the given distance in a random horizontal direction.</summary>
         Public Function Around(ByVal distance As Single) As Vector3
             Dim a As Double = World.Random.NextDouble() * System.Math.PI * 2
@@ -111,10 +107,6 @@ Namespace GTA
 
         Public Function ToGround() As Vector3
             Return New Vector3(X, Y, World.GroundZ)
-        End Function
-
-        Public Function ToHeading() As Single
-            Return Helper.DirectionToHeading(Me)
         End Function
 
         Public Overrides Function ToString() As String
@@ -189,16 +181,6 @@ Namespace GTA
         Public ReadOnly Property isValid As Boolean
             Get
                 Return Hash <> 0
-            End Get
-        End Property
-        Public ReadOnly Property isPed As Boolean
-            Get
-                Return World.PedModel(Me)
-            End Get
-        End Property
-        Public ReadOnly Property isVehicle As Boolean
-            Get
-                Return World.VehicleModel(Me)
             End Get
         End Property
 

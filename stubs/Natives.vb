@@ -54,7 +54,7 @@ Namespace GTA
 
         Private Sub Fill()
             ' loading always reports ready
-            For Each n As String In {"HAS_MODEL_LOADED", "HAVE_ANIMS_LOADED", "HAS_SCRIPT_LOADED", "IS_MODEL_IN_CDIMAGE", "HAS_COLLISION_FOR_MODEL_LOADED", "HAS_CHAR_ANIM_FINISHED_", "IS_SCREEN_FADED_IN"}
+            For Each n As String In {"HAS_MODEL_LOADED", "HAVE_ANIMS_LOADED", "HAS_SCRIPT_LOADED"}
                 Add(n, Function(a) True)
             Next
             Add("IS_NETWORK_SESSION", Function(a) Game.NetworkSession)
@@ -64,7 +64,6 @@ Namespace GTA
 
             ' screen text
             Add("PRINT_STRING_WITH_LITERAL_STRING_NOW", Sub(a) Host.Out("[screen] " & CStr(a(1))))
-            Add("PRINT_STRING_WITH_LITERAL_STRING", Sub(a) Host.Out("[screen] " & CStr(a(1))))
             Add("DISPLAY_TEXT_WITH_LITERAL_STRING", Sub(a) Graphics.Drawn(CStr(a(3))))
 
             ' ground
@@ -87,7 +86,6 @@ Namespace GTA
                                End Sub)
             Add("ALTER_WANTED_LEVEL", Sub(a) Wanted().wanted = CInt(a(1)))
             Add("ALTER_WANTED_LEVEL_NO_DROP", Sub(a) Wanted().wanted = System.Math.Max(Wanted().wanted, CInt(a(1))))
-            Add("STORE_WANTED_LEVEL", Sub(a) SetOut(a, 1, Wanted().wanted))
             Add("IS_WANTED_LEVEL_GREATER", Function(a) Wanted().wanted > CInt(a(1)))
             Add("GET_MAX_WANTED_LEVEL", Sub(a) SetOut(a, 0, 6))
             Add("SMASH_CAR_WINDOW", Sub(a) Ent(Of Vehicle)(a, 0).windowsSmashed.Add(CInt(a(1))))
@@ -142,7 +140,8 @@ Namespace GTA
                                                    p.Weapons(CType(CInt(a(1)), Weapon)).Ammo = CInt(a(2))
                                                    p.Weapons.CurrentType = CType(CInt(a(1)), Weapon)
                                                End Sub)
-            ' the stand-in's table of weapon models, for the weapons the tests use
+            ' the weapon models that getPedWeaponConfig looks up: the stand-in knows the glock's and the
+            ' grenade's, any other weapon has no model
             Add("GET_WEAPONTYPE_MODEL", Sub(a)
                                             Select Case CType(CInt(a(0)), Weapon)
                                                 Case Weapon.Handgun_Glock : SetOut(a, 1, New Model("w_glock"))

@@ -180,24 +180,6 @@ Namespace GTA
             v = Ini.Read(file, section, key)
             Return If(v, def)
         End Function
-        Public Function GetValueInteger(ByVal key As String, ByVal section As String, ByVal def As Integer) As Integer
-            Dim i As Integer
-            If Integer.TryParse(GetValueString(key, section, ""), i) Then Return i
-            Return def
-        End Function
-        Public Function GetValueFloat(ByVal key As String, ByVal section As String, ByVal def As Single) As Single
-            Dim f As Single
-            If Single.TryParse(GetValueString(key, section, ""), f) Then Return f
-            Return def
-        End Function
-        Public Function GetValueBool(ByVal key As String, ByVal section As String, ByVal def As Boolean) As Boolean
-            Dim b As Boolean
-            If Boolean.TryParse(GetValueString(key, section, ""), b) Then Return b
-            Return def
-        End Function
-        Public Function GetValueKey(ByVal key As String, ByVal section As String, ByVal def As Keys) As Keys
-            Return Helper.StringToKey(GetValueString(key, section, ""), def)
-        End Function
 
         Public Sub SetValue(ByVal key As String, ByVal section As String, ByVal value As System.Object)
             changes(section & "/" & key) = CStr(value)

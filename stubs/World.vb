@@ -45,12 +45,6 @@ Namespace GTA
         Friend Shared Sub Remember(ByVal name As String)
             names(Model.HashOf(name)) = name
         End Sub
-        Friend Shared Function PedModel(ByVal m As Model) As Boolean
-            Return entities.Exists(Function(e) TypeOf e Is Ped AndAlso e.Model = m)
-        End Function
-        Friend Shared Function VehicleModel(ByVal m As Model) As Boolean
-            Return entities.Exists(Function(e) TypeOf e Is Vehicle AndAlso e.Model = m)
-        End Function
 
         ''' <summary>Moves everything by the real time gone since the last step.</summary>
         Public Shared Sub [Step]()
@@ -115,9 +109,6 @@ Namespace GTA
         Public Shared Function GetAllPeds() As Ped()
             Return Near(Of Ped)(Vector3.Zero, 0, Nothing)
         End Function
-        Public Shared Function GetAllPeds(ByVal m As Model) As Ped()
-            Return Near(Of Ped)(Vector3.Zero, 0, m)
-        End Function
         Public Shared Function GetPeds(ByVal pos As Vector3, ByVal radius As Single) As Ped()
             Return Near(Of Ped)(pos, radius, Nothing)
         End Function
@@ -130,17 +121,11 @@ Namespace GTA
         Public Shared Function GetVehicles(ByVal pos As Vector3, ByVal radius As Single) As Vehicle()
             Return Near(Of Vehicle)(pos, radius, Nothing)
         End Function
-        Public Shared Function GetVehicles(ByVal pos As Vector3, ByVal radius As Single, ByVal m As Model) As Vehicle()
-            Return Near(Of Vehicle)(pos, radius, m)
-        End Function
         Public Shared Function GetAllObjects() As [Object]()
             Return Near(Of [Object])(Vector3.Zero, 0, Nothing)
         End Function
         Public Shared Function GetAllObjects(ByVal m As Model) As [Object]()
             Return Near(Of [Object])(Vector3.Zero, 0, m)
-        End Function
-        Public Shared Function GetAllObjects(ByVal pos As Vector3, ByVal radius As Single) As [Object]()
-            Return Near(Of [Object])(pos, radius, Nothing)
         End Function
 
         Public Shared Function CreateObject(ByVal m As Model, ByVal pos As Vector3) As [Object]

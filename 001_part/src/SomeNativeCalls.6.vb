@@ -373,8 +373,6 @@ Partial Public Class SomeNativeCalls
     Return -1
   End Function
 
-
-
   Public Shared Function TakeScreenShot(ByVal bWindowed As Boolean, ByVal path As String) As Boolean
     Dim h As Size
     Dim w, h2 As Integer
@@ -419,7 +417,6 @@ Partial Public Class SomeNativeCalls
     Next codec
     Return Nothing
   End Function
-
 
   Public Shared Sub debugListAdd(ByVal sMsg As String)
     debugList.Add(sMsg)

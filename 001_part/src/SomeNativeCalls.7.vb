@@ -19,7 +19,6 @@ Imports System.Runtime.InteropServices
 
 Partial Public Class SomeNativeCalls
 
-
     Public Shared Function isUnderWater(ByVal pos As Vector3, Optional ByVal zOffset As Double = 0) As Boolean
         Dim waterHeight As New GTA.Native.Pointer(GetType(Single))
         GTA.Native.Function.Call("GET_WATER_HEIGHT", pos.X, pos.Y, pos.Z, waterHeight)

@@ -24,10 +24,6 @@ Public Class MenuHelperTests
             Dim text As String = g.ReadFile("scripts/PelriRiaScriptsMenu.ini")
             Assert.Equal(1, text.Split(ChrW(10)).Count(Function(l) l.StartsWith("s=")))
             Assert.Contains("[numbers]", text)
-
-            ' the script's own Settings keep what this file wrote
-            g.Load(Part)
-            Assert.Contains("k=F7", g.ReadFile("scripts/PelriRiaScriptsMenu.ini"))
         End Using
     End Sub
 

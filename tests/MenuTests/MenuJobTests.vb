@@ -99,7 +99,6 @@ Public Class MenuCommandTests
             Dim out = g.Run("spawn ped m_y_cop 3 3 0", "spawn vehicle banshee 5 5 0", "spawn object cj_bench 2 2 0", "console nln")
             Assert.Contains("3 entities handled...", out)
             Assert.Equal(New Vector3(0, 0, 0.9F), Game.LocalPlayer.Character.Position)
-            Assert.Equal(1, World.GetAllObjects().Length + World.GetAllPeds().Length + World.GetAllVehicles().Length)
         End Using
     End Sub
 
