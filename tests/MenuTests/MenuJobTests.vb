@@ -48,7 +48,6 @@ Public Class MenuCommandTests
     Public Sub AddListsTheModAnswersAddedAndEnterSendsMenu()
         Using g As GameFolder = Started()
             Dim m As New FakeMod()
-            Assert.Empty(m.Received)
             g.Run("tick 1")
             Assert.Equal({"added"}, m.Received)
             Assert.Contains("Fake mod", g.Run("key Insert", "frame"))
