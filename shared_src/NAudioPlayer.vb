@@ -42,4 +42,10 @@ Public Class NAudioPlayer
     Public Sub seek(ByVal iMs As Integer)
         reader.CurrentTime = TimeSpan.FromMilliseconds(iMs)
     End Sub
+
+    ''' <summary>Stops the output and closes it and the file.</summary>
+    Public Sub Dispose()
+        output.Dispose()
+        reader.Dispose()
+    End Sub
 End Class

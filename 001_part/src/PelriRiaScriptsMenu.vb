@@ -260,7 +260,8 @@ Partial Public Class PelriRiaScriptsMenu : Inherits Script
 
     Private Sub general_tick(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Tick
         If mMenu.main_tick() Then Me.enterPressed()
-        If gunzMenu.main_tick() Then Me.enterPressed()
+        ' A controller confirm in the gun menu is handled as its Enter key.
+        If gunzMenu.main_tick() Then Me.keyDownHandler(Me, New GTA.KeyEventArgs(Keys.Enter))
     End Sub
 
     Private Sub console_CMD(ByVal sender As Object, ByVal e As ConsoleEventArgs) Handles MyBase.ConsoleCommand

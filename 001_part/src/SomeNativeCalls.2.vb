@@ -6,10 +6,11 @@ Partial Public Class SomeNativeCalls
     Public Shared Sub debugMsg(ByVal sMsg As String, Optional ByVal iDisplayTime As Short = 5000, Optional ByVal bScreenMsg As Boolean = True, Optional ByVal bConsoleMsg As Boolean = True, Optional ByVal sLogFile As String = "")
         If bScreenMsg Then Native.Function.Call("PRINT_STRING_WITH_LITERAL_STRING_NOW", "STRING", sMsg, iDisplayTime, 1)
         If bConsoleMsg Then Game.Console.Print(sMsg)
-        ' The writer is reopened only when the file name changes. A new StreamWriter overwrites
-        ' that file.
+        ' The writer is reopened only when the file name changes; the old one is closed first. A new
+        ' StreamWriter overwrites that file.
         If sLogFile <> "" Then
             If sLogFile <> lastLogFile Then
+                If tmpLogFile IsNot Nothing Then tmpLogFile.Close()
                 tmpLogFile = New System.IO.StreamWriter(sLogFile)
                 lastLogFile = sLogFile
             End If
@@ -46,9 +47,9 @@ Partial Public Class SomeNativeCalls
                     ' centre or a point 2 units ahead of or behind it lies within the radius.
                     If thisVeh IsNot Nothing AndAlso (thisVeh.Position.DistanceTo(pos) <= radius OrElse thisVeh.GetOffsetPosition(Vector3.RelativeFront * 2).DistanceTo(pos) <= radius OrElse thisVeh.GetOffsetPosition(Vector3.RelativeBack * 2).DistanceTo(pos) <= radius) Then
                         ' Example: radius 10, car 4 away gives impact 6. A car hit only by its
-                        ' front or back point has a centre beyond the radius, so its impact is
-                        ' below zero.
+                        ' front or back point has a centre beyond the radius, so its impact is 0.
                         impact = radius - thisVeh.Position.DistanceTo(pos)
+                        If impact < 0 Then impact = 0
                         dir = Vector3.Normalize(thisVeh.Position + Vector3.WorldUp - pos)
                         thisVeh.ApplyForce(dir * impact, dir * 0.5)
                         For i As Short = 0 To 4
@@ -170,16 +171,16 @@ Partial Public Class SomeNativeCalls
     ''' <param name="iModel">the model to load: ex = busid</param>
     ''' <returns>true on success or false on failure</returns>
     Public Shared Function requestModel(ByVal iModel As Integer, Optional ByVal timeOut As Short = 500) As Boolean
-        ' t0 is set once for both attempts. After the first timeout, the second attempt gets a
-        ' single 10 ms check before it fails.
+        ' Each attempt gets its own timeOut; a model that loaded in the last wait counts as loaded.
         Dim t0 As DateTime = Now
         For i As Short = 1 To 2
+            t0 = Now
             Native.Function.Call("REQUEST_MODEL", iModel)
             Dim modelLoaded As Boolean = Native.Function.Call(Of Boolean)("HAS_MODEL_LOADED", iModel)
             While modelLoaded = False
                 Game.WaitInCurrentScript(10)
                 modelLoaded = Native.Function.Call(Of Boolean)("HAS_MODEL_LOADED", iModel)
-                If (Now.Subtract(t0).TotalMilliseconds > timeOut) Then
+                If modelLoaded = False AndAlso (Now.Subtract(t0).TotalMilliseconds > timeOut) Then
                     If i = 1 Then Exit While 'try again
                     Return False 'error loading the model
                 End If

@@ -354,9 +354,9 @@ Partial Public Class SomeNativeCalls
     End Sub
 
     ''' <summary>
-    ''' Only a new vehicle is placed at pos, made visible, unfrozen and protected. Vehicles from the
-    ''' idle list or the world scan come back as they are. With bReuse False a new vehicle is always
-    ''' created.
+    ''' Only a new vehicle is placed at pos, made visible and unfrozen. Vehicles from the idle list or
+    ''' the world scan come back as they are; a new one and one taken by the world scan are
+    ''' protected. With bReuse False a new vehicle is always created.
     ''' </summary>
     Public Shared Function createVehicle(ByRef veh As GTA.Vehicle, ByVal sModel As String, ByVal pos As Vector3, ByVal bReuse As Boolean) As GTA.Vehicle
         If veh Is Nothing Then
@@ -378,6 +378,7 @@ Partial Public Class SomeNativeCalls
                         Try
                             If Not v Is Nothing AndAlso Not protectedCars.Contains(v) Then
                                 veh = v
+                                protectedCars.Add(v)
                                 Exit For
                             End If
                         Catch

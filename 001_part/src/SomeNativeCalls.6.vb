@@ -132,6 +132,8 @@ Partial Public Class SomeNativeCalls
       Loop
     Catch ex As Exception
       Call debugMsg("Error while reading weapon info: " + ex.Message, 5000, True, True, "")
+    Finally
+      If w IsNot Nothing Then w.Close()
     End Try
   End Sub
 
@@ -179,8 +181,8 @@ Partial Public Class SomeNativeCalls
   Public Shared Function setCharDrawableVar(ByVal p As Ped, ByVal component As Integer, ByVal compVar As Integer, ByVal texVar As Integer) As Boolean
     Dim changedFlag As Integer = getCharDrawableVariation(p, component)
 
-    ' The texture range comes from the drawable worn now; an out-of-range texture falls back to 0.
-    Dim uVar As Integer = getCharMaxTetureVar(p, component)
+    ' The texture range comes from the new drawable; an out-of-range texture falls back to 0.
+    Dim uVar As Integer = getCharMaxTetureVar(p, component, compVar)
     If texVar <= uVar Then
       uVar = texVar
     Else
@@ -400,6 +402,8 @@ Partial Public Class SomeNativeCalls
     Dim myEncoderParameter As New EncoderParameter(myEncoder, 100L)
     myEncoderParameters.Param(0) = myEncoderParameter
     bmp.Save(path, myImageCodecInfo, myEncoderParameters)
+    g.Dispose()
+    bmp.Dispose()
 
     ' A file already present at this path also returns True.
     Return IO.File.Exists(path)

@@ -268,8 +268,9 @@ explode:
                     If fakeExplosionRadius > 0 Then
                         AddFakeExplosion(explosionPos, fakeExplosionRadius, 1.0, PTFXExplosion, soundExplosion, protectedPedsList, carToAttach.Position, 1.0, True)
                     End If
-                    ' With released False and ready still False, the next tick takes the re-attach
-                    ' branch.
+                    ' With released False and ready still False, the ticks take the re-attach branch,
+                    ' which attaches the rocket 100 ms after the explosion.
+                    timeWaitReattach = Now
                     released = False
                     Return True
 tickActiveRocket:
@@ -417,7 +418,7 @@ tickActiveRocket:
                 Dim s As String
                 Try
                     s = Space(128)
-                    mciSendString("status " & sAlias & " length", s, 255, 0)
+                    mciSendString("status " & sAlias & " length", s, 128, 0)
                     Return Integer.Parse(s.Trim())
                 Catch
                     Return 0
@@ -480,6 +481,9 @@ tickActiveRocket:
                 mciSendString("close " & sAlias, 0, 0, 0)
                 ' Freeing the alias lets a new player reuse it.
                 NIBSoundAliasList.Remove(sAlias)
+            Else
+                nPlayer.Dispose()
+                bWorking = False
             End If
             loopingSound = False
             loopSound = False
@@ -578,7 +582,7 @@ tickActiveRocket:
                 If Not timeCount >= time Then
                     ' Time advances 20 per call, not by real time, so 3000 lasts 150 calls.
                     timeCount += 20
-                    If bCenter = True Then drawTextWithEffect.drawCentered(e.Graphics, sMsg, YPos) Else drawTextWithEffect.draw(e.Graphics, sMsg, x * height_Coef, YPos)
+                    If bCenter = True Then drawTextWithEffect.drawCentered(e.Graphics, sMsg, YPos) Else drawTextWithEffect.draw(e.Graphics, sMsg, x, YPos)
                 End If
             End If
         End Sub
@@ -611,7 +615,7 @@ tickActiveRocket:
 
         Sub draw(ByVal g As GTA.Graphics, ByVal text As String, ByVal x As Double, ByVal y As Double)
 
-            g.DrawRectangle(CSng(840 * height_Coef), CSng((y + 11.0) * height_Coef), CSng(1680 * width_Coef), CSng(29.0 * height_Coef), backGroundColor)
+            g.DrawRectangle(CSng(840 * width_Coef), CSng((y + 11.0) * height_Coef), CSng(1680 * width_Coef), CSng(29.0 * height_Coef), backGroundColor)
             font.Effect = FontEffect.Outline
             font.EffectColor = textShadowColor
             g.DrawText(text, CSng(x * width_Coef), CSng(y * height_Coef), textColor, font)

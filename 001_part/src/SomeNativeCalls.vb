@@ -602,8 +602,7 @@ Partial Public Class SomeNativeCalls
 #End Region
 #Region "correctFileName"
     ''' <summary>
-    ''' Strips characters not allowed in Windows file names. The last replacement removes only two
-    ''' consecutive apostrophes.
+    ''' Strips characters not allowed in Windows file names.
     ''' </summary>
     Public Shared Function correctFileName(ByVal sname As String) As String
         Dim s As String = sname
@@ -615,7 +614,7 @@ Partial Public Class SomeNativeCalls
         s = s.Replace("*", "")
         s = s.Replace("|", "")
         s = s.Replace("?", "")
-        s = s.Replace("''", "")
+        s = s.Replace("""", "")
         Return s
     End Function
 #End Region
@@ -624,10 +623,9 @@ Partial Public Class SomeNativeCalls
         ' An existing file is never overwritten.
         If Not System.IO.File.Exists(fileName) Then
 
-            Dim fs As System.IO.FileStream = New System.IO.FileStream(fileName, System.IO.FileMode.OpenOrCreate)
-            My.Resources.Resources.ResourceManager.GetStream(resourceName).CopyTo(fs)
-            fs.Close()
-            fs.Dispose()
+            Using fs As System.IO.FileStream = New System.IO.FileStream(fileName, System.IO.FileMode.OpenOrCreate), rs As System.IO.Stream = My.Resources.Resources.ResourceManager.GetStream(resourceName)
+                rs.CopyTo(fs)
+            End Using
         End If
     End Sub
 #End Region

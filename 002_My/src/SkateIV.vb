@@ -1711,6 +1711,7 @@ Public Class SkateIV
                     Next
                     If canAdd = True Then
                         editGrind_tmpGrind.positionsListOriginal.Add(pAux)
+                        If Not grindPointsList.Contains(editGrind_tmpGrind) Then grindPointsList.Add(editGrind_tmpGrind)
                         msg("Point added...", 3000)
                     Else
                         msg("Point can't be added, is close to another point...", 5000)
@@ -1734,9 +1735,10 @@ Public Class SkateIV
             If editingGrind = False Then
                 If key = Keys.N Then
                     editingGrind = True
-                    ' The new rail is in grindPointsList from this moment, through its
-                    ' constructor, before it is saved.
+                    ' The new rail is listed in grindPointsList from its first point on, before it is
+                    ' saved: its constructor lists it, and it is taken out again until then.
                     editGrind_tmpGrind = New TGrindLocation
+                    grindPointsList.Remove(editGrind_tmpGrind)
                     mMenu.Hide()
                     mFindingGrindMenu.Hide()
                     mGrindEditMenu.Show()
@@ -2760,8 +2762,8 @@ Public Class SkateIV
         If e.Command.ToLower() = scriptCommandLine.ToLower() Then showMenu()
     End Sub
     ''' <summary>
-    ''' Runs once, at least 300 ms after the script is created. It sets bModLoaded only on success,
-    ''' so a failed check stops here and the script stays inactive.
+    ''' Runs once, at least 300 ms after the script is created. It sets bModLoaded on success, and
+    ''' on a failed check, which leaves bModOK False so the script stays inactive.
     ''' </summary>
     Private Sub loadMod()
         If bModLoaded = False AndAlso Now.Subtract(timerLoadMod).TotalMilliseconds > 300 Then
@@ -2802,6 +2804,7 @@ Public Class SkateIV
             If bModOK = False Then
                 msg(myNative.getScriptName & ": You can't use this script in this kind of MP mode, only in party mode.")
                 Game.Console.Print(myNative.getScriptName & ": You can't use this script in multiplayer because this is considered cheating.")
+                bModLoaded = True
                 Exit Sub
             End If
             photoMode = myNative.mainSettings.settingsGetString("photoMode", "general", "0", True) = "1"
@@ -3101,7 +3104,7 @@ Public Class SkateIV
         mSkateMenu.Hide()
     End Sub
     Private Sub GraphicsEventHandler(sender As Object, e As GTA.GraphicsEventArgs) Handles MyBase.PerFrameDrawing
-        If bModLoaded = False Then Exit Sub
+        If bModOK = False OrElse bModLoaded = False Then Exit Sub
         DisplayMessage.Tick(e)
         mMenu.Tick(e.Graphics)
         mDeckSelecion.Tick(e.Graphics)

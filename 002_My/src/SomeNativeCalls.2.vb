@@ -53,17 +53,16 @@ Partial Public Class SomeNativeCalls
         correctFileName = correctFileName.Replace("*", "")
         correctFileName = correctFileName.Replace("|", "")
         correctFileName = correctFileName.Replace("?", "")
-        correctFileName = correctFileName.Replace("''", "")
+        correctFileName = correctFileName.Replace("""", "")
     End Function
 
     Public Shared Sub saveResourceToDisk(ByVal resourceName As String,
                                   ByVal fileName As String)
         ' An existing file is never overwritten, even if the resource has changed.
         If Not IO.File.Exists(fileName) Then
-            Dim FsTmp As New IO.FileStream(fileName, IO.FileMode.OpenOrCreate)
-            My.Resources.ResourceManager.GetStream(resourceName).CopyTo(FsTmp)
-            FsTmp.Close()
-            FsTmp.Dispose()
+            Using FsTmp As New IO.FileStream(fileName, IO.FileMode.OpenOrCreate), rsTmp As IO.Stream = My.Resources.ResourceManager.GetStream(resourceName)
+                rsTmp.CopyTo(FsTmp)
+            End Using
         End If
     End Sub
 
@@ -83,6 +82,7 @@ Partial Public Class SomeNativeCalls
             ' StreamWriter(path) creates or overwrites the file, so switching back to an earlier
             ' file name starts that file empty.
             If sLogFile <> lastLogFile Then
+                If Not tmpLogFile Is Nothing Then tmpLogFile.Close()
                 tmpLogFile = New IO.StreamWriter(sLogFile)
                 lastLogFile = sLogFile
             End If
@@ -129,8 +129,9 @@ Partial Public Class SomeNativeCalls
                     veh.GetOffsetPosition(Vector3.RelativeFront * 2).DistanceTo(pos) > radius AndAlso
                     veh.GetOffsetPosition(Vector3.RelativeBack * 2).DistanceTo(pos) > radius) Then Continue For
                 ' tmpdist falls linearly with distance: radius 10 and a vehicle 4 away give 6 for
-                ' both push and damage.
+                ' both push and damage. A vehicle hit only by its front or back point gets 0.
                 tmpdist = radius - veh.Position.DistanceTo(pos)
+                If tmpdist < 0 Then tmpdist = 0
 
                 ' Adding WorldUp before normalizing tilts every push upward, so targets are lifted
                 ' as well as pushed out.
@@ -279,17 +280,17 @@ Partial Public Class SomeNativeCalls
 
     Public Shared Function requestModel(ByVal iModel As Integer, _
                                 Optional timeOut As Short = 500) As Boolean
-        ' startTime is set once for both attempts, so they share one timeOut budget; the second
-        ' attempt gets a fresh REQUEST_MODEL and one 10 ms poll before the time check returns
-        ' False.
+        ' startTime is set again for each attempt, so each gets its own timeOut budget; a model that
+        ' loaded during the last poll is not reported as a failure.
         Dim startTime As DateTime = Now
         For i As Short = 1 To 2
+            startTime = Now
             Native.Function.Call("REQUEST_MODEL", iModel)
             requestModel = Native.Function.Call(Of Boolean)("HAS_MODEL_LOADED", iModel)
             Do Until requestModel
                 Game.WaitInCurrentScript(10)
                 requestModel = Native.Function.Call(Of Boolean)("HAS_MODEL_LOADED", iModel)
-                If Now.Subtract(startTime).TotalMilliseconds > timeOut Then
+                If Not requestModel AndAlso Now.Subtract(startTime).TotalMilliseconds > timeOut Then
                     'second attempt?
                     If i = 1 Then
                         Exit Do

@@ -30,6 +30,7 @@ Partial Public Class SomeNativeCalls
                             Try
                                 If Not v Is Nothing AndAlso Not protectedCars.Contains(v) Then
                                     veh = v
+                                    protectedCars.Add(v)
                                     Exit For
                                 End If
                             Catch : End Try
@@ -45,8 +46,8 @@ Partial Public Class SomeNativeCalls
                     veh.CurrentRoom = Game.LocalPlayer.Character.CurrentRoom
                     veh.Visible = True
                     veh.FreezePosition = False
-                    ' Only vehicles created here are added to protectedCars, so a later call will
-                    ' not take them as reusable world vehicles.
+                    ' Vehicles created here, like those taken by the world scan, are added to
+                    ' protectedCars, so a later call will not take them as reusable world vehicles.
                     If Not protectedCars.Contains(veh) Then protectedCars.Add(veh)
                 End If
                 ' Releases the model request whether or not the vehicle was created.
@@ -222,7 +223,7 @@ Partial Public Class SomeNativeCalls
         Dim ptfxShell As String = ""
         Dim weaponName As String = ""
         Try
-            Dim xr As New XmlTextReader(sFile)
+            Using xr As New XmlTextReader(sFile)
             ' With no resolver, no external DTD or entity is fetched while reading.
             xr.XmlResolver = Nothing
             While xr.Read()
@@ -287,6 +288,7 @@ Partial Public Class SomeNativeCalls
                     End If
                 Catch : End Try
             End While
+            End Using
         Catch ex As Exception
             debugMsg("Error while reading weapon info: " & ex.Message, 5000, True, True, "")
         End Try
@@ -362,9 +364,8 @@ Partial Public Class SomeNativeCalls
     ''' <remarks>Returns true it drawable variation was successfuly setted</remarks>
     Public Shared Function setCharDrawableVar(ByVal p As Ped, ByVal component As Integer, ByVal compVar As Integer, ByVal texVar As Integer) As Boolean
         Dim prevCompVar As Integer = getCharDrawableVariation(p, component)
-        ' The texture limit comes from the drawable worn before the change; a texVar above it is
-        ' replaced by 0.
-        Dim maxTexVar As Integer = getCharMaxTetureVar(p, component, -1)
+        ' The texture limit comes from the new drawable; a texVar above it is replaced by 0.
+        Dim maxTexVar As Integer = getCharMaxTetureVar(p, component, compVar)
         If texVar > maxTexVar Then texVar = 0
         GTA.Native.Function.Call("SET_CHAR_COMPONENT_VARIATION", p, component, compVar, texVar)
         ' True only when the drawable id changed, so setting the drawable the ped already wears

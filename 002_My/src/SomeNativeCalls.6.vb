@@ -121,7 +121,7 @@ Call mciSendString(("seek " & Me.sAlias & " to start"), 0, 0, 0)
 
             Try
                 Dim rString As String = Space(128)
-                Call mciSendString(("status " & Me.sAlias & " length"), rString, 255, 0)
+                Call mciSendString(("status " & Me.sAlias & " length"), rString, 128, 0)
                 ' Text that is not an integer gives 0 instead of throwing.
                 getLength = Integer.Parse(rString.Trim)
             Catch
@@ -213,11 +213,14 @@ Call mciSendString(("seek " & Me.sAlias & " to start"), 0, 0, 0)
         'stops and deletes the object.
         Public Sub delete()
             If bWorking = False Then Exit Sub
-            ' Only the MCI path closes a device and frees the alias. In NAudio mode only the loop
-            ' flags are cleared, and bWorking stays True.
+            ' The MCI path closes the device and frees the alias. In NAudio mode the player and its
+            ' file are closed, and the player stops working.
             If bUseNaudio2 = False Then
                 Call mciSendString(("close " & sAlias), 0, 0, 0)
                 NIBSoundAliasList.Remove(sAlias)
+            Else
+                nPlayer.Dispose()
+                bWorking = False
             End If
 
             loopingSound = False
@@ -319,7 +322,7 @@ Call mciSendString(("seek " & Me.sAlias & " to start"), 0, 0, 0)
                 If bCenter = True Then
                     drawTextWithEffect.drawCentered(e.Graphics, sMsg, YPos)
                 Else
-                    drawTextWithEffect.draw(e.Graphics, sMsg, x * height_Coef, YPos)
+                    drawTextWithEffect.draw(e.Graphics, sMsg, x, YPos)
                 End If
 
             End If
@@ -348,7 +351,7 @@ Call mciSendString(("seek " & Me.sAlias & " to start"), 0, 0, 0)
         End Sub
 
         Public Sub draw(ByVal g As GTA.Graphics, ByVal text As String, x As Double, y As Double)
-            g.DrawRectangle(840 * height_Coef, (y + 11) * height_Coef, 1680 * width_Coef, 29 * height_Coef, backGroundColor)
+            g.DrawRectangle(840 * width_Coef, (y + 11) * height_Coef, 1680 * width_Coef, 29 * height_Coef, backGroundColor)
             font.Effect = GTA.FontEffect.Shadow
             font.EffectColor = textShadowColor
             g.DrawText(text, x * width_Coef, y * height_Coef, textColor, font)

@@ -25,6 +25,8 @@ Public Class SkateEditorTests
             Assert.Contains("[point_1]", ini)
             Assert.DoesNotContain("[point_2]", ini)
             Assert.Contains("Grind edit mode", Texts(g))
+            ' a new rail left with no point is not listed: no error in edit or find mode
+            Assert.DoesNotContain(g.Run("key N", "tick 110", "key Enter", "tick 2"), Function(l) l.Contains("Exception"))
             g.Run("key N", "key LButton", "key Enter")
             Assert.Contains("You need to add at least two grind points for each grind location...", Texts(g))
             Assert.Single(Directory.GetFiles(IO.Path.Combine(g.Path, "scripts", "Skate IV"), "*_grind.ini"))
