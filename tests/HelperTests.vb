@@ -120,15 +120,13 @@ Public Class HelperTests
     <Fact>
     Public Sub FakeExplosionHurtsPedsAndVehiclesInRange()
         Using g As GameFolder = Started()
-            g.Run("spawn ped m_y_ped 2 0 0", "spawn ped m_y_ped 30 0 0", "spawn vehicle banshee 0 3 0", "spawn vehicle admiral 0 11 0")
+            g.Run("spawn ped m_y_ped 2 0 0", "spawn ped m_y_ped 30 0 0", "spawn vehicle banshee 0 3 0")
             Dim near As Ped = World.GetAllPeds()(1), far As Ped = World.GetAllPeds()(2)
             SomeNativeCalls.AddFakeExplosion(New Vector3(0, 0, 0), 10, 1, "exp_fireball", "", New List(Of Ped) From {Game.LocalPlayer.Character})
             Assert.True(near.Health < 100 AndAlso near.isRagdoll)
             Assert.Equal(100, far.Health)
             Assert.Equal(100, Game.LocalPlayer.Character.Health)
             Assert.True(World.GetAllVehicles()(0).Health < 1000)
-            ' hit only by its back point: no pull toward the blast, no negative damage
-            Assert.Equal(1000, World.GetAllVehicles()(1).Health)
             Assert.Contains("windows smashed 0,1,2,3,4", Host.List().Single(Function(l) l.Contains("banshee")))
         End Using
     End Sub

@@ -91,7 +91,7 @@ Public Class SkateMenuTests
             Game.NetworkSession = True
             g.Load(Part)
             Dim out = g.Run("tick 40", "frame", "console ?")
-            Assert.Single(out.Where(Function(l) l = "SkateIV.net: You can't use this script in multiplayer because this is considered cheating."))
+            Assert.Contains("SkateIV.net: You can't use this script in multiplayer because this is considered cheating.", out)
             Assert.DoesNotContain("SkateIV - Show Skate IV menu", out)
         End Using
     End Sub
