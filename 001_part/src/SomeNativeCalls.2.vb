@@ -172,9 +172,8 @@ Partial Public Class SomeNativeCalls
     ''' <returns>true on success or false on failure</returns>
     Public Shared Function requestModel(ByVal iModel As Integer, Optional ByVal timeOut As Short = 500) As Boolean
         ' Each attempt gets its own timeOut; a model that loaded in the last wait counts as loaded.
-        Dim t0 As DateTime = Now
         For i As Short = 1 To 2
-            t0 = Now
+            Dim t0 As DateTime = Now
             Native.Function.Call("REQUEST_MODEL", iModel)
             Dim modelLoaded As Boolean = Native.Function.Call(Of Boolean)("HAS_MODEL_LOADED", iModel)
             While modelLoaded = False

@@ -280,11 +280,10 @@ Partial Public Class SomeNativeCalls
 
     Public Shared Function requestModel(ByVal iModel As Integer, _
                                 Optional timeOut As Short = 500) As Boolean
-        ' startTime is set again for each attempt, so each gets its own timeOut budget; a model that
-        ' loaded during the last poll is not reported as a failure.
-        Dim startTime As DateTime = Now
+        ' startTime is set for each attempt, so each gets its own timeOut budget; a model that loaded
+        ' during the last poll is not reported as a failure.
         For i As Short = 1 To 2
-            startTime = Now
+            Dim startTime As DateTime = Now
             Native.Function.Call("REQUEST_MODEL", iModel)
             requestModel = Native.Function.Call(Of Boolean)("HAS_MODEL_LOADED", iModel)
             Do Until requestModel
