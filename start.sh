@@ -10,8 +10,8 @@ ln -sfn scripts game/Scripts
 mkdir -p game/pc/data/maps/props/commercial
 [ -f game/pc/data/maps/props/commercial/clothes.ide ] || printf 'objs\nend\n' > game/pc/data/maps/props/commercial/clothes.ide
 cp stubs/bin/Release/net48/ScriptHookDotNet.exe game/
-for part in 001_part 002_My; do
-  [ -d "$part/src/bin/Release/net48" ] && cp "$part"/src/bin/Release/net48/*.dll game/scripts/
+for part in PelriRiaScriptsMenu SkateIV; do
+  [ -d "$part/bin/Release/net48" ] && cp "$part"/bin/Release/net48/*.dll game/scripts/
 done
 cd game
 MONO_IOMAP=all exec mono ScriptHookDotNet.exe
