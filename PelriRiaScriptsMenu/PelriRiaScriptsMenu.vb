@@ -114,16 +114,16 @@ Partial Public Class PelriRiaScriptsMenu : Inherits Script
         ' Polls every 5 ms for about 500 ms at most. The three scripts are started only if all of
         ' them loaded within that time.
         Dim sT As DateTime = Now()
-        ' Used only as a flag. -1 marks that the wait timed out.
-        Dim i As Bone = CType(0, Bone)
+        ' Set when the wait timed out.
+        Dim bTimedOut As Boolean = False
         Do While Not ([Function].Call(Of Boolean)("HAS_SCRIPT_LOADED", "SPcellphone") AndAlso [Function].Call(Of Boolean)("HAS_SCRIPT_LOADED", "SPcellphoneMain") AndAlso [Function].Call(Of Boolean)("HAS_SCRIPT_LOADED", "SPcellphoneNetwork"))
             Game.WaitInCurrentScript(5)
             If Now.Subtract(sT).TotalMilliseconds > 500 Then
-                i = CType(-1, Bone)
+                bTimedOut = True
                 Exit Do
             End If
         Loop
-        If i <> CType(-1, Bone) Then
+        If Not bTimedOut Then
             [Function].Call("START_NEW_SCRIPT", "SPcellphoneMain", 16888)
             [Function].Call("START_NEW_SCRIPT", "SPcellphone", 16888)
             [Function].Call("START_NEW_SCRIPT", "SPcellphoneNetwork", 16888)
@@ -195,9 +195,9 @@ Partial Public Class PelriRiaScriptsMenu : Inherits Script
                         ' Without the toggle, the pickup spawns on the ground 2 units ahead. With
                         ' it, the pickup spawns 0.7 ahead and 0.5 down, at the player's feet. Both
                         ' carry 1000 rounds.
-                        Pickup.CreateWeaponPickup(((Player.Character.Position.ToGround()) + ((Player.Character.Direction * 2.0F))), CType(CInt(gunzMenu.actualItem().oVariable), Weapon), 1000)
+                        Pickup.CreateWeaponPickup(Player.Character.Position.ToGround() + Player.Character.Direction * 2.0F, CType(gunzMenu.actualItem().oVariable, Weapon), 1000)
                     Else
-                        Pickup.CreateWeaponPickup(((Player.Character.Position + ((Player.Character.Direction * 0.7F))) + (Vector3.WorldDown * 0.5F)), CType(CInt(gunzMenu.actualItem().oVariable), Weapon), 1000)
+                        Pickup.CreateWeaponPickup(Player.Character.Position + Player.Character.Direction * 0.7F + Vector3.WorldDown * 0.5F, CType(gunzMenu.actualItem().oVariable, Weapon), 1000)
                     End If
                 End If
             ElseIf e.Key = Keys.Back Then : gunzMenu.Hide()
@@ -251,7 +251,7 @@ Partial Public Class PelriRiaScriptsMenu : Inherits Script
     ''' </summary>
     Private Sub loadPreview(ByVal item As TmenuItems)
         Try
-            item.tex = New Texture(System.IO.File.ReadAllBytes((item.sPreviewImg)))
+            item.tex = New Texture(System.IO.File.ReadAllBytes(item.sPreviewImg))
             item.bDrawTex = True
         Catch
             item.bDrawTex = False
@@ -329,7 +329,7 @@ Partial Public Class PelriRiaScriptsMenu : Inherits Script
             ' it. A failed move is ignored, and the entity is still released and counted.
             Dim pPos As Vector3 = Player.Character.Position
             Dim lConflictModels As New List(Of Integer)
-            Dim iLim As Integer = 0
+            Dim iHandled As Integer = 0
 
             For Each p As GTA.Ped In World.GetAllPeds()
                 Try
@@ -340,7 +340,7 @@ Partial Public Class PelriRiaScriptsMenu : Inherits Script
                     Game.Console.Print("Setting NoLongerNeeded for ped (" + CStr(p.Position.DistanceTo(Game.CurrentCamera.Position)) + ")")
                 Catch
                 End Try
-                iLim += 1
+                iHandled += 1
                 myNative.NoLongerNeededSafely(p)
             Next
             For Each v As GTA.Vehicle In World.GetAllVehicles()
@@ -353,7 +353,7 @@ Partial Public Class PelriRiaScriptsMenu : Inherits Script
                     End If
                 Catch
                 End Try
-                iLim += 1
+                iHandled += 1
                 myNative.NoLongerNeededSafely(v)
             Next
             For Each o As GTA.Object In World.GetAllObjects()
@@ -367,7 +367,7 @@ Partial Public Class PelriRiaScriptsMenu : Inherits Script
                     Game.Console.Print("Setting NoLongerNeeded for object (" + CStr(o.Position.DistanceTo(Game.CurrentCamera.Position)) + ")")
                 Catch
                 End Try
-                iLim += 1
+                iHandled += 1
                 myNative.NoLongerNeededSafely(o)
             Next
             Try
@@ -382,7 +382,7 @@ Partial Public Class PelriRiaScriptsMenu : Inherits Script
             End Try
             Player.Character.isRagdoll = False
             SomeNativeCalls.waitEx(1000)
-            SomeNativeCalls.debugMsg(CStr(iLim) + " entities handled...", 1000, True, True, "")
+            SomeNativeCalls.debugMsg(CStr(iHandled) + " entities handled...", 1000, True, True, "")
             SomeNativeCalls.debugMsg("Done! You should use reloadscripts now...", 3000, True, True, "")
         End If
 

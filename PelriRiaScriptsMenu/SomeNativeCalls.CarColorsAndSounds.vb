@@ -435,7 +435,7 @@ Partial Public Class SomeNativeCalls
         ' that same object without asking the game again.
         If Me.gameCam Is Nothing Then
             Dim ptr As Pointer = New Pointer(GetType(Camera))
-            [Function].Call("GET_GAME_CAM", New Parameter(0) {ptr})
+            [Function].Call("GET_GAME_CAM", ptr)
             ' The Pointer was created for the Camera type, so the native result can be cast to a
             ' Camera here.
             Me.gameCam = CType(ptr, Camera)
@@ -482,27 +482,24 @@ Partial Public Class SomeNativeCalls
     End Function
 
     ''' <summary>
-    ''' ID defaults to -1 and is passed to the native call unchanged. The array bound of 1 gives two
-    ''' arguments, ID then sound name.
+    ''' ID defaults to -1 and is passed to the native call unchanged, then the sound name.
     ''' </summary>
     Public Shared Sub playSound(ByVal SoundName As String, Optional ByVal ID As Integer = -1)
-        [Function].Call("PLAY_SOUND", New Parameter(1) {CType(ID, Parameter), SoundName})
+        [Function].Call("PLAY_SOUND", ID, SoundName)
     End Sub
 
     ''' <summary>
-    ''' The array bound of 4 gives five arguments in the order the native call takes them: ID, sound
-    ''' name, X, Y, Z.
+    ''' Five arguments in the order the native call takes them: ID, sound name, X, Y, Z.
     ''' </summary>
     Public Shared Sub playSoundFromPos(ByVal SoundName As String, ByVal pos As Vector3, Optional ByVal ID As Integer = -1)
-        [Function].Call("PLAY_SOUND_FROM_POSITION", New Parameter(4) {CType(ID, Parameter), SoundName, pos.X, pos.Y, pos.Z})
+        [Function].Call("PLAY_SOUND_FROM_POSITION", ID, SoundName, pos.X, pos.Y, pos.Z)
     End Sub
 
     ''' <summary>
-    ''' The array bound of 2 gives three arguments: ID, sound name and the object the sound is
-    ''' played from.
+    ''' Three arguments: ID, sound name and the object the sound is played from.
     ''' </summary>
     Public Shared Sub playSoundFromObject(ByVal SoundName As String, ByVal obj As GTA.Object, Optional ByVal ID As Integer = -1)
-        [Function].Call("PLAY_SOUND_FROM_OBJECT", New Parameter(2) {CType(ID, Parameter), SoundName, obj})
+        [Function].Call("PLAY_SOUND_FROM_OBJECT", ID, SoundName, obj)
 
     End Sub
 

@@ -8,8 +8,8 @@ Partial Public Class SomeNativeCalls
     Public Sub scarePeds(ByVal pos As Vector3, ByVal round As Double, ByVal increaseWanted As Short, Optional ByVal excludePeds As List(Of Ped) = Nothing)
         ' The stamp is taken before any work, so a call that throws still blocks the next one for
         ' 1000 ms. An unset stamp is Date.MinValue, so the first call always runs.
-        If DateAndTime.Now.Subtract(timeWaitScarePedsAgain).TotalMilliseconds < 1000 Then Exit Sub
-        timeWaitScarePedsAgain = DateAndTime.Now()
+        If Now.Subtract(timeWaitScarePedsAgain).TotalMilliseconds < 1000 Then Exit Sub
+        timeWaitScarePedsAgain = Now()
         Dim p As Ped
         Try
             ' Drops the oldest entries until 25 remain. Listed peds are never tasked again, so
@@ -62,8 +62,8 @@ Partial Public Class SomeNativeCalls
     Public Sub scarePedsAux(ByVal pos As Vector3, ByVal round As Double, ByVal increaseWanted As Short, ByVal attacker As Ped)
         ' Uses its own stamp and list, so it can run in the same second as scarePeds without
         ' either one blocking the other.
-        If DateAndTime.Now.Subtract(timeWaitScarePedsAuxAgain).TotalMilliseconds < 1000 Then Exit Sub
-        timeWaitScarePedsAuxAgain = DateAndTime.Now()
+        If Now.Subtract(timeWaitScarePedsAuxAgain).TotalMilliseconds < 1000 Then Exit Sub
+        timeWaitScarePedsAuxAgain = Now()
         Dim p As Ped
         Try
             While scaredPedsAuxList.Count > 25

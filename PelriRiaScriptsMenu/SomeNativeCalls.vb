@@ -124,9 +124,9 @@ Partial Public Class SomeNativeCalls
         ' aimTexture ends as 0 if the dictionary fails to load and -1 if the native calls throw.
         ' drawGameCrosshair treats both as "no texture" and draws rectangles instead.
         Try
-            txdID = GTA.Native.Function.Call(Of Integer)("LOAD_TXD", New Parameter() {sTxdCrosshair})
+            txdID = GTA.Native.Function.Call(Of Integer)("LOAD_TXD", sTxdCrosshair)
             If txdID > 0 Then
-                aimTexture = GTA.Native.Function.Call(Of Integer)("GET_TEXTURE", New Parameter() {txdID, sTextureCrosshair})
+                aimTexture = GTA.Native.Function.Call(Of Integer)("GET_TEXTURE", txdID, sTextureCrosshair)
             End If
         Catch
             aimTexture = -1
@@ -220,10 +220,10 @@ Partial Public Class SomeNativeCalls
             ' type was passed.
             If p.CurrentVehicle IsNot Nothing Then
 
-                GTA.Native.Function.Call("SET_CHAR_FORCE_DIE_IN_CAR", New Parameter() {p, 1})
-                GTA.Native.Function.Call("damage_char", New Parameter() {p, amount, 1})
+                GTA.Native.Function.Call("SET_CHAR_FORCE_DIE_IN_CAR", p, 1)
+                GTA.Native.Function.Call("damage_char", p, amount, 1)
             Else
-                GTA.Native.Function.Call("damage_char", New Parameter() {p, amount, CInt(type)})
+                GTA.Native.Function.Call("damage_char", p, amount, CInt(type))
             End If
         Catch
 
@@ -385,7 +385,7 @@ Partial Public Class SomeNativeCalls
         currentWeapon = p.Weapons.Current
         p.Weapons(gun).Ammo = ammo
         If currentWeapon = 0 Then
-            GTA.Native.Function.Call("GIVE_DELAYED_WEAPON_TO_CHAR", New Parameter() {p, currentWeapon, 0, 1})
+            GTA.Native.Function.Call("GIVE_DELAYED_WEAPON_TO_CHAR", p, currentWeapon, 0, 1)
             p.Weapons(currentWeapon).Select()
         Else
             p.Weapons(currentWeapon).Select()
@@ -432,7 +432,7 @@ Partial Public Class SomeNativeCalls
     Public Function attachBlipToCoord(ByVal pos As Vector3) As Blip
         ' The native writes the new blip into the pointer, which is then returned as a Blip.
         Dim p As Native.Pointer = New Native.Pointer(GetType(Blip))
-        GTA.Native.Function.Call("ADD_BLIP_FOR_COORD", New Parameter() {pos.X, pos.Y, pos.Z, p})
+        GTA.Native.Function.Call("ADD_BLIP_FOR_COORD", pos.X, pos.Y, pos.Z, p)
         Return p
     End Function
 #End Region
@@ -486,7 +486,7 @@ Partial Public Class SomeNativeCalls
             p.Task.WarpIntoVehicle(v, VehicleSeat.Driver)
             waitEx(timeOut)
             If p.CurrentVehicle <> v OrElse Not p.isSittingInVehicle Then
-                GTA.Native.Function.Call("WARP_CHAR_INTO_CAR", New Parameter() {p, v})
+                GTA.Native.Function.Call("WARP_CHAR_INTO_CAR", p, v)
                 waitEx(timeOut)
             End If
             Return (p.CurrentVehicle = v AndAlso p.isSittingInVehicle)
@@ -514,7 +514,7 @@ Partial Public Class SomeNativeCalls
         End If
         ' The shared pointer is reset to 0, so a call that writes nothing yields 0.
         objectHealthPointer.SetValue(0)
-        GTA.Native.Function.Call("GET_OBJECT_HEALTH", New Parameter() {o, objectHealthPointer})
+        GTA.Native.Function.Call("GET_OBJECT_HEALTH", o, objectHealthPointer)
         ' The raw value is divided by 1000000, so a raw 1000000 returns 1.
         Return objectHealthPointer.Value / 1000000
     End Function
@@ -526,7 +526,7 @@ Partial Public Class SomeNativeCalls
             objectHealthPointer = New Native.Pointer(GetType(Single))
         End If
         objectHealthPointer.SetValue(0)
-        GTA.Native.Function.Call("GET_OBJECT_MASS", New Parameter() {o, objectHealthPointer})
+        GTA.Native.Function.Call("GET_OBJECT_MASS", o, objectHealthPointer)
         Return objectHealthPointer.Value
     End Function
 #End Region
@@ -570,7 +570,7 @@ Partial Public Class SomeNativeCalls
         If aimTexture > 0 Then
             ' DRAW_SPRITE takes screen fractions. The height fraction is multiplied by the aspect
             ' ratio so the sprite is square: at 1920x1080 and size 1 that is 28.8 px on each side.
-            GTA.Native.Function.Call("DRAW_SPRITE", New Parameter() {aimTexture, pos2D.X / Game.Resolution.Width, pos2D.Y / (Game.Resolution.Height), (0.015 * sizeMulti), (0.015 * screenCoef * sizeMulti), 0, CInt(drawColor.R), CInt(drawColor.G), CInt(drawColor.B), CInt(drawColor.A)})
+            GTA.Native.Function.Call("DRAW_SPRITE", aimTexture, pos2D.X / Game.Resolution.Width, pos2D.Y / (Game.Resolution.Height), (0.015 * sizeMulti), (0.015 * screenCoef * sizeMulti), 0, CInt(drawColor.R), CInt(drawColor.G), CInt(drawColor.B), CInt(drawColor.A))
         Else
             ' Fallback crosshair: four arms centred 10*sizeMulti from the aim point. The black
             ' rectangles, one unit larger, are drawn first so the white ones on top leave an
@@ -590,14 +590,14 @@ Partial Public Class SomeNativeCalls
 #End Region
 #Region "setObjectHealth"
     Public Shared Sub setObjectHealth(ByVal o As GTA.Object, ByVal health As Single)
-        GTA.Native.Function.Call("SET_OBJECT_HEALTH", New Parameter() {o, health})
+        GTA.Native.Function.Call("SET_OBJECT_HEALTH", o, health)
     End Sub
 #End Region
 #Region "setObjectMass"
     Public Shared Sub setObjectMass(ByVal o As GTA.Object, ByVal mass As Double, Optional ByVal center As Vector3 = Nothing)
         ' An omitted center is a zero Vector3, because Vector3 is a structure and Nothing gives
         ' its default.
-        GTA.Native.Function.Call("SET_OBJECT_PHYSICS_PARAMS", New Parameter() {o, mass, -100.0, center.X, center.Y, center.Z, 0, 0, 0, 0, 0})
+        GTA.Native.Function.Call("SET_OBJECT_PHYSICS_PARAMS", o, mass, -100.0, center.X, center.Y, center.Z, 0, 0, 0, 0, 0)
     End Sub
 #End Region
 #Region "correctFileName"

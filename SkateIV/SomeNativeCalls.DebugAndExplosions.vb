@@ -14,7 +14,7 @@ Partial Public Class SomeNativeCalls
         If aimTexture > 0 Then
             ' DRAW_SPRITE takes screen fractions: (960, 540) on 1920x1080 becomes (0.5, 0.5). The
             ' height is also scaled by screenCoef.
-            Native.Function.Call("DRAW_SPRITE", New Parameter() {aimTexture, pos2D.X / Game.Resolution.Width, pos2D.Y / Game.Resolution.Height, 0.015 * sizeMulti, 0.015 * screenCoef * sizeMulti, 0, CInt(drawColor.R), CInt(drawColor.G), CInt(drawColor.B), CInt(drawColor.A)})
+            Native.Function.Call("DRAW_SPRITE", aimTexture, pos2D.X / Game.Resolution.Width, pos2D.Y / Game.Resolution.Height, 0.015 * sizeMulti, 0.015 * screenCoef * sizeMulti, 0, CInt(drawColor.R), CInt(drawColor.G), CInt(drawColor.B), CInt(drawColor.A))
         Else
             'not loaded or error loading the textures -> use simple geometric form
             drawRectX(pos2D.X - 10 * sizeMulti, pos2D.Y, 8 * sizeMulti, 4 * sizeMulti, Color.Black)
@@ -32,11 +32,11 @@ Partial Public Class SomeNativeCalls
 
     'call from thread
     Public Shared Sub setObjectHealth(ByVal o As GTA.Object, ByVal health As Single)
-        Native.Function.Call("SET_OBJECT_HEALTH", New GTA.Native.Parameter() {o, health})
+        Native.Function.Call("SET_OBJECT_HEALTH", o, health)
     End Sub
 
     Public Shared Sub setObjectMass(ByVal o As GTA.Object, ByVal mass As Double, Optional ByVal center As Vector3 = Nothing)
-        Native.Function.Call("SET_OBJECT_PHYSICS_PARAMS", New Native.Parameter() {o, mass, -100.0, center.X, center.Y, center.Z, 0, 0, 0, 0, 0})
+        Native.Function.Call("SET_OBJECT_PHYSICS_PARAMS", o, mass, -100.0, center.X, center.Y, center.Z, 0, 0, 0, 0, 0)
     End Sub
 
     ''' <summary>
@@ -73,7 +73,7 @@ Partial Public Class SomeNativeCalls
                         Optional ByVal sLogFile As String = "")
         If bScreenMsg Then
             ' iDisplayTime is a Short, so display time cannot exceed 32767 ms.
-            Native.Function.Call("PRINT_STRING_WITH_LITERAL_STRING_NOW", New Native.Parameter() {"STRING", sMsg, CInt(iDisplayTime), 1})
+            Native.Function.Call("PRINT_STRING_WITH_LITERAL_STRING_NOW", "STRING", sMsg, CInt(iDisplayTime), 1)
         End If
         If bConsoleMsg Then
             Game.Console.Print(sMsg)
@@ -140,11 +140,11 @@ Partial Public Class SomeNativeCalls
 
                 'broken windows
                 For i As Short = 0 To 4
-                    Native.Function.Call("SMASH_CAR_WINDOW", New Native.Parameter() {veh, CInt(i)})
+                    Native.Function.Call("SMASH_CAR_WINDOW", veh, CInt(i))
                 Next
 
-                Native.Function.Call("damage_car", New Native.Parameter() {veh, pos.X, pos.Y, pos.Z,
-                            50 * tmpdist, tmpdist * 100 * damageMulti})
+                Native.Function.Call("damage_car", veh, pos.X, pos.Y, pos.Z,
+                            50 * tmpdist, tmpdist * 100 * damageMulti)
 
                 ' With protectedPos left at Vector3.Zero, vehicles within 10 units of the world
                 ' origin never explode.
@@ -174,17 +174,17 @@ Partial Public Class SomeNativeCalls
 
                     ' The push never drops below 2.5, so peds near the edge still move visibly.
                     If tmpdist < 2.5 Then
-                        P.ApplyForce(direction * CType(2.5, Single), direction * CType(0.5, Single))
+                        P.ApplyForce(direction * 2.5F, direction * 0.5F)
                     Else
-                        P.ApplyForce(direction * tmpdist, direction * CType(0.5, Single))
+                        P.ApplyForce(direction * tmpdist, direction * 0.5F)
                     End If
                     ' Peds on foot take ten times the damage of seated peds at the same distance.
-                    Native.Function.Call("DAMAGE_CHAR", New Native.Parameter() {P, intDist * 10, 2})
+                    Native.Function.Call("DAMAGE_CHAR", P, intDist * 10, 2)
                 Else
                     ' Seated peds die outright when the rounded distance value reaches their
                     ' health.
                     If intDist < P.Health Then
-                        Native.Function.Call("DAMAGE_CHAR", New Native.Parameter() {P, intDist, 2})
+                        Native.Function.Call("DAMAGE_CHAR", P, intDist, 2)
                     Else
                         'highly unlikely
                         P.Die()

@@ -69,87 +69,87 @@ Partial Public Class SomeNativeCalls
             stopSound(iID)
             Return iID
         Else
-            Return Native.Function.Call(Of Integer)("get_sound_id", New Native.Parameter() {})
+            Return Native.Function.Call(Of Integer)("get_sound_id")
         End If
 
 
     End Function
 
     Public Shared Sub playSound(ByVal SoundName As String, Optional ByVal ID As Integer = -1)
-        Native.Function.Call("PLAY_SOUND", New Native.Parameter() {ID, SoundName})
+        Native.Function.Call("PLAY_SOUND", ID, SoundName)
     End Sub
     Public Shared Sub playSoundFromPos(ByVal SoundName As String, ByVal pos As Vector3, Optional ByVal ID As Integer = -1)
-        Native.Function.Call("PLAY_SOUND_FROM_POSITION", New Native.Parameter() {ID, SoundName, pos.X, pos.Y, pos.Z})
+        Native.Function.Call("PLAY_SOUND_FROM_POSITION", ID, SoundName, pos.X, pos.Y, pos.Z)
     End Sub
     Public Shared Sub playSoundFromObject(ByVal SoundName As String, ByVal obj As [Object], Optional ByVal ID As Integer = -1)
-        Native.Function.Call("PLAY_SOUND_FROM_OBJECT", New Native.Parameter() {ID, SoundName, obj})
+        Native.Function.Call("PLAY_SOUND_FROM_OBJECT", ID, SoundName, obj)
     End Sub
     Public Shared Sub playSoundFromPed(ByVal SoundName As String, ByVal ped As Ped, Optional ByVal ID As Integer = -1)
-        Native.Function.Call("PLAY_SOUND_FROM_PED", New Native.Parameter() {ID, SoundName, ped})
+        Native.Function.Call("PLAY_SOUND_FROM_PED", ID, SoundName, ped)
     End Sub
     Public Shared Sub playSoundFromVehicle(ByVal SoundName As String, ByVal veh As Vehicle, Optional ByVal ID As Integer = -1)
 
-        Native.Function.Call("PLAY_SOUND_FROM_VEHICLE", New Native.Parameter() {ID, SoundName, veh})
+        Native.Function.Call("PLAY_SOUND_FROM_VEHICLE", ID, SoundName, veh)
     End Sub
     Public Shared Sub stopSound(ByVal ID As Integer)
 
         ''''stops Looped Sounds
-        Native.Function.Call("STOP_SOUND", New Native.Parameter() {ID})
+        Native.Function.Call("STOP_SOUND", ID)
     End Sub
     Public Shared Sub stopPTFX(ByVal ID As Integer)
-        Native.Function.Call("stop_ptfx", New Native.Parameter() {ID})
+        Native.Function.Call("stop_ptfx", ID)
     End Sub
     Public Shared Function startPTFX(ByVal ptfx As String, ByVal pos As Vector3, ByVal rot As Vector3, Optional ByVal size As Double = 1.0F) As Integer
-        Return Native.Function.Call(Of Integer)("START_PTFX", New Native.Parameter() {ptfx, pos.X, pos.Y, pos.Z, rot.X, rot.Y, rot.Z, size})
+        Return Native.Function.Call(Of Integer)("START_PTFX", ptfx, pos.X, pos.Y, pos.Z, rot.X, rot.Y, rot.Z, size)
     End Function
     Public Shared Function startPTFXOnPed(ByVal ptfx As String, ByVal ped As Ped, ByVal offset As Vector3, ByVal rot As Vector3, Optional ByVal size As Double = 1.0F) As Integer
-        Return Native.Function.Call(Of Integer)("START_PTFX_ON_PED", New Native.Parameter() {ptfx, ped, offset.X, offset.Y, offset.Z, rot.X, rot.Y, rot.Z, size})
+        Return Native.Function.Call(Of Integer)("START_PTFX_ON_PED", ptfx, ped, offset.X, offset.Y, offset.Z, rot.X, rot.Y, rot.Z, size)
     End Function
     Public Shared Function startPTFXOnPedBone(ByVal ptfx As String, ByVal ped As Ped, ByVal bone As GTA.Bone, ByVal offset As Vector3, ByVal rot As Vector3, Optional ByVal size As Double = 1.0F) As Integer
         ' The bone enum is sent as its integer value, placed after the rotation and before the
         ' size.
-        Return Native.Function.Call(Of Integer)("START_PTFX_ON_PED_BONE", New Native.Parameter() {ptfx, ped, offset.X, offset.Y, offset.Z, rot.X, rot.Y, rot.Z, CInt(bone), size})
+        Return Native.Function.Call(Of Integer)("START_PTFX_ON_PED_BONE", ptfx, ped, offset.X, offset.Y, offset.Z, rot.X, rot.Y, rot.Z, CInt(bone), size)
     End Function
     Public Shared Function startPTFXOnObject(ByVal ptfx As String, ByVal obj As [Object], ByVal offset As Vector3, ByVal rot As Vector3, Optional ByVal size As Double = 1.0F) As Integer
-        Return Native.Function.Call(Of Integer)("START_PTFX_ON_OBJ", New Native.Parameter() {ptfx, obj, offset.X, offset.Y, offset.Z, rot.X, rot.Y, rot.Z, size})
+        Return Native.Function.Call(Of Integer)("START_PTFX_ON_OBJ", ptfx, obj, offset.X, offset.Y, offset.Z, rot.X, rot.Y, rot.Z, size)
     End Function
     Public Shared Function startPTFXOnObjectBone(ByVal ptfx As String, ByVal obj As [Object], ByVal bone As GTA.Bone, ByVal offset As Vector3, ByVal rot As Vector3, Optional ByVal size As Double = 1.0F) As Integer
-        Return Native.Function.Call(Of Integer)("START_PTFX_ON_OBJ_BONE", New Native.Parameter() {ptfx, obj, offset.X, offset.Y, offset.Z, rot.X, rot.Y, rot.Z, CInt(bone), size})
+        Return Native.Function.Call(Of Integer)("START_PTFX_ON_OBJ_BONE", ptfx, obj, offset.X, offset.Y, offset.Z, rot.X, rot.Y, rot.Z, CInt(bone), size)
     End Function
     Public Shared Function startPTFXOnVehicle(ByVal ptfx As String, ByVal veh As Vehicle, ByVal offset As Vector3, ByVal rot As Vector3, Optional ByVal size As Double = 1.0F) As Integer
-        Return Native.Function.Call(Of Integer)("START_PTFX_ON_VEH", New Native.Parameter() {ptfx, veh, offset.X, offset.Y, offset.Z, rot.X, rot.Y, rot.Z, size})
+        Return Native.Function.Call(Of Integer)("START_PTFX_ON_VEH", ptfx, veh, offset.X, offset.Y, offset.Z, rot.X, rot.Y, rot.Z, size)
     End Function
     Public Shared Sub triggerPTFX(ByVal ptfx As String, ByVal pos As Vector3, ByVal rot As Vector3, Optional ByVal size As Double = 1.0F)
-        Native.Function.Call("TRIGGER_PTFX", New Native.Parameter() {ptfx, pos.X, pos.Y, pos.Z, rot.X, rot.Y, rot.Z, size})
+        Native.Function.Call("TRIGGER_PTFX", ptfx, pos.X, pos.Y, pos.Z, rot.X, rot.Y, rot.Z, size)
     End Sub
     Public Shared Sub triggerPTFXOnPed(ByVal ptfx As String, ByVal ped As Ped, ByVal offset As Vector3, ByVal rot As Vector3, Optional ByVal size As Double = 1.0F)
-        Native.Function.Call("TRIGGER_PTFX_ON_PED", New Native.Parameter() {ptfx, ped, offset.X, offset.Y, offset.Z, rot.X, rot.Y, rot.Z, size})
+        Native.Function.Call("TRIGGER_PTFX_ON_PED", ptfx, ped, offset.X, offset.Y, offset.Z, rot.X, rot.Y, rot.Z, size)
     End Sub
     Public Shared Sub triggerPTFXOnPedBone(ByVal ptfx As String, ByVal ped As Ped, ByVal bone As GTA.Bone, ByVal offset As Vector3, ByVal rot As Vector3, Optional ByVal size As Double = 1.0F)
-        Native.Function.Call("TRIGGER_PTFX_ON_PED_BONE", New Native.Parameter() {ptfx, ped, offset.X, offset.Y, offset.Z, rot.X, rot.Y, rot.Z, CInt(bone), size})
+        Native.Function.Call("TRIGGER_PTFX_ON_PED_BONE", ptfx, ped, offset.X, offset.Y, offset.Z, rot.X, rot.Y, rot.Z, CInt(bone), size)
     End Sub
     Public Shared Sub triggerPTFXOnObject(ByVal ptfx As String, ByVal obj As [Object], ByVal offset As Vector3, ByVal rot As Vector3, Optional ByVal size As Double = 1.0F)
-        Native.Function.Call("TRIGGER_PTFX_ON_OBJ", New Native.Parameter() {ptfx, obj, offset.X, offset.Y, offset.Z, rot.X, rot.Y, rot.Z, size})
+        Native.Function.Call("TRIGGER_PTFX_ON_OBJ", ptfx, obj, offset.X, offset.Y, offset.Z, rot.X, rot.Y, rot.Z, size)
     End Sub
     Public Shared Sub triggerPTFXOnVehicle(ByVal ptfx As String, ByVal veh As Vehicle, ByVal offset As Vector3, ByVal rot As Vector3, Optional ByVal size As Double = 1.0F)
-        Native.Function.Call("TRIGGER_PTFX_ON_VEH", New Native.Parameter() {ptfx, veh, offset.X, offset.Y, offset.Z, rot.X, rot.Y, rot.Z, size})
+        Native.Function.Call("TRIGGER_PTFX_ON_VEH", ptfx, veh, offset.X, offset.Y, offset.Z, rot.X, rot.Y, rot.Z, size)
     End Sub
     Public Shared Sub updatePTFX(ByVal ID As Integer, ByVal newPos As Vector3, ByVal newRot As Vector3)
-        Native.Function.Call("UPDATE_PTFX_OFFSETS", New Native.Parameter() {ID, newPos.X, newPos.Y, newPos.Z, newRot.X, newRot.Y, newRot.Z})
+        Native.Function.Call("UPDATE_PTFX_OFFSETS", ID, newPos.X, newPos.Y, newPos.Z, newRot.X, newRot.Y, newRot.Z)
     End Sub
     Public Sub setAnimPercent(ByVal p As Ped, ByVal animSetName As String, ByVal animName As String, ByVal percent As Double)
         ' A ped of Nothing falls back to the local player's character. The same applies in the
         ' other character animation helpers.
         If p Is Nothing Then p = Game.LocalPlayer.Character
-        Native.Function.Call("SET_CHAR_ANIM_CURRENT_TIME", New Native.Parameter() {p, animSetName, animName, percent})
+        Native.Function.Call("SET_CHAR_ANIM_CURRENT_TIME", p, animSetName, animName, percent)
     End Sub
     Public Sub setAnimSpeed(ByVal p As Ped, ByVal animSetName As String, ByVal animName As String, ByVal speed As Double)
         If p Is Nothing Then p = Game.LocalPlayer.Character
-        Native.Function.Call("SET_CHAR_ANIM_SPEED", New Native.Parameter() {p, animSetName, animName, speed})
+        Native.Function.Call("SET_CHAR_ANIM_SPEED", p, animSetName, animName, speed)
     End Sub
     Public Sub setAllAnimsSpeed(ByVal p As Ped, ByVal speed As Double)
         If p Is Nothing Then p = Game.LocalPlayer.Character
-        Native.Function.Call("SET_CHAR_ALL_ANIMS_SPEED", New Native.Parameter() {p, speed})
+        Native.Function.Call("SET_CHAR_ALL_ANIMS_SPEED", p, speed)
     End Sub
     Public Function securePlayAnim(ByVal p As Ped, ByVal animset As AnimationSet, ByVal animName As String, ByVal speed As Double, Optional ByVal animFlag As AnimationFlags = 0, Optional ByVal timeOut As Short = 500) As Boolean
         If p Is Nothing Then p = Game.LocalPlayer.Character
@@ -177,12 +177,12 @@ Partial Public Class SomeNativeCalls
             sAnimSetName = DirectCast(animSet, String)
         End If
 
-        Dim b As Boolean = Native.Function.Call(Of Boolean)("IS_CHAR_PLAYING_ANIM", New Native.Parameter() {p, sAnimSetName, animName})
+        Dim b As Boolean = Native.Function.Call(Of Boolean)("IS_CHAR_PLAYING_ANIM", p, sAnimSetName, animName)
 
         If b Then
             Dim f As New Pointer(GetType(Single))
 
-            Native.Function.Call("GET_CHAR_ANIM_CURRENT_TIME", New Native.Parameter() {p, sAnimSetName, animName, f})
+            Native.Function.Call("GET_CHAR_ANIM_CURRENT_TIME", p, sAnimSetName, animName, f)
             ' The result stays True only while the reported current time is below timeToIgnore. A
             ' caller can therefore treat an animation that has run past that point as not playing.
             b = f.Value < timeToIgnore
@@ -195,7 +195,7 @@ Partial Public Class SomeNativeCalls
 
         ' Object animation natives take the animation name before the set name, the opposite order
         ' from the character natives above.
-        Native.Function.Call("PLAY_OBJECT_ANIM", New Native.Parameter() {o, animName, animset.Name, startSpeed, bLoop, 1})
+        Native.Function.Call("PLAY_OBJECT_ANIM", o, animName, animset.Name, startSpeed, bLoop, 1)
         Dim fWait As Double = 10.0
 
         ' This uses the same 10 ms countdown as securePlayAnim. The check goes through
@@ -213,10 +213,10 @@ Partial Public Class SomeNativeCalls
     End Function
     Public Sub setObjAnimSpeed(ByVal o As [Object], ByVal animSet As AnimationSet, ByVal animName As String, ByVal speed As Double)
 
-        Native.Function.Call("SET_OBJECT_ANIM_SPEED", New Native.Parameter() {o, animName, animSet.Name, speed})
+        Native.Function.Call("SET_OBJECT_ANIM_SPEED", o, animName, animSet.Name, speed)
     End Sub
     Public Sub setObjAnimPercent(ByVal o As [Object], ByVal animSet As AnimationSet, ByVal animName As String, ByVal perc As Double)
-        Native.Function.Call("SET_OBJECT_ANIM_CURRENT_TIME", New Native.Parameter() {o, animName, animSet.Name, perc})
+        Native.Function.Call("SET_OBJECT_ANIM_CURRENT_TIME", o, animName, animSet.Name, perc)
 
 
     End Sub
@@ -224,7 +224,7 @@ Partial Public Class SomeNativeCalls
 
         ' An empty animation name returns False without calling the native.
         If animName = "" Then Return False
-        Dim b As Boolean = Native.Function.Call(Of Boolean)("IS_object_PLAYING_ANIM", New Native.Parameter() {o, animName, animSet.Name})
+        Dim b As Boolean = Native.Function.Call(Of Boolean)("IS_object_PLAYING_ANIM", o, animName, animSet.Name)
 
         If b Then
             b = getObjAnimCurrentTime(o, animSet, animName) < timeToIgnore
@@ -235,7 +235,7 @@ Partial Public Class SomeNativeCalls
     Public Function getObjAnimCurrentTime(ByVal o As [Object], ByVal animSet As AnimationSet, ByVal animName As String) As Double
         Dim f As New Pointer(GetType(Single))
 
-        Native.Function.Call("GET_OBJECT_ANIM_CURRENT_TIME", New Native.Parameter() {o, animName, animSet.Name, f})
+        Native.Function.Call("GET_OBJECT_ANIM_CURRENT_TIME", o, animName, animSet.Name, f)
 
 
         Return CDbl(f.Value)
@@ -244,11 +244,11 @@ Partial Public Class SomeNativeCalls
     Public Function loadAnimSet(ByVal sAnimSet As String, Optional ByVal iTimeout As Short = 1000) As Boolean
         Dim iSpentTime As Short = 0
 
-        Native.Function.Call("request_anims", New Native.Parameter() {sAnimSet})
+        Native.Function.Call("request_anims", sAnimSet)
 
         ' This counts up in 10 ms steps, so the default 1000 means up to 100 polls. It returns
         ' False when the set has not loaded within iTimeout.
-        While (iSpentTime < iTimeout) AndAlso Not Native.Function.Call(Of Boolean)("HAVE_ANIMS_LOADED", New Native.Parameter() {sAnimSet})
+        While (iSpentTime < iTimeout) AndAlso Not Native.Function.Call(Of Boolean)("HAVE_ANIMS_LOADED", sAnimSet)
             iSpentTime += 10
             Game.WaitInCurrentScript(10)
         End While
@@ -287,41 +287,41 @@ Partial Public Class SomeNativeCalls
 
     Public Sub drawCorona(ByVal pos As Vector3, ByVal diameter As Double, ByVal red As Short, ByVal green As Short, ByVal blue As Short)
         ' The colour components are widened to Integer and passed on without clamping to 0–255.
-        Native.Function.Call("draw_corona", New Native.Parameter() {pos.X, pos.Y, pos.Z, diameter, 0, 0, CInt(red), CInt(green), CInt(blue)})
+        Native.Function.Call("draw_corona", pos.X, pos.Y, pos.Z, diameter, 0, 0, CInt(red), CInt(green), CInt(blue))
 
 
     End Sub
 
     Public Shared Sub drawCheckpoint(ByVal pos As Vector3, ByVal diameter As Double, ByVal red As Short, ByVal green As Short, ByVal blue As Short, ByVal alpha As Short)
         ' The colour and alpha components are widened to Integer and passed on without clamping.
-        Native.Function.Call("DRAW_CHECKPOINT_WITH_ALPHA", New Native.Parameter() {pos.X, pos.Y, pos.Z, diameter, CInt(red), CInt(green), CInt(blue), CInt(alpha)})
+        Native.Function.Call("DRAW_CHECKPOINT_WITH_ALPHA", pos.X, pos.Y, pos.Z, diameter, CInt(red), CInt(green), CInt(blue), CInt(alpha))
 
 
     End Sub
 
     Public Sub setCarCollision(ByVal car As Vehicle, ByVal bCollision As Boolean)
-        Native.Function.Call("set_car_collision", New Native.Parameter() {car, bCollision})
+        Native.Function.Call("set_car_collision", car, bCollision)
 
     End Sub
     Public Sub setPedCollision(ByVal ped As Ped, ByVal bCollision As Boolean)
-        Native.Function.Call("SET_CHAR_COLLISION", New Native.Parameter() {ped, bCollision})
+        Native.Function.Call("SET_CHAR_COLLISION", ped, bCollision)
     End Sub
 
     Public Function getWantedLevel() As Integer
 
         ' Thresholds are tested from the highest down, and the first "greater than n" that holds
         ' gives n + 1. Testing upward would return 1 for any wanted player.
-        If Native.Function.Call(Of Boolean)("IS_WANTED_LEVEL_GREATER", New Native.Parameter() {Game.LocalPlayer, 5}) Then
+        If Native.Function.Call(Of Boolean)("IS_WANTED_LEVEL_GREATER", Game.LocalPlayer, 5) Then
             Return 6
-        ElseIf Native.Function.Call(Of Boolean)("IS_WANTED_LEVEL_GREATER", New Native.Parameter() {Game.LocalPlayer, 4}) Then
+        ElseIf Native.Function.Call(Of Boolean)("IS_WANTED_LEVEL_GREATER", Game.LocalPlayer, 4) Then
             Return 5
-        ElseIf Native.Function.Call(Of Boolean)("IS_WANTED_LEVEL_GREATER", New Native.Parameter() {Game.LocalPlayer, 3}) Then
+        ElseIf Native.Function.Call(Of Boolean)("IS_WANTED_LEVEL_GREATER", Game.LocalPlayer, 3) Then
             Return 4
-        ElseIf Native.Function.Call(Of Boolean)("IS_WANTED_LEVEL_GREATER", New Native.Parameter() {Game.LocalPlayer, 2}) Then
+        ElseIf Native.Function.Call(Of Boolean)("IS_WANTED_LEVEL_GREATER", Game.LocalPlayer, 2) Then
             Return 3
-        ElseIf Native.Function.Call(Of Boolean)("IS_WANTED_LEVEL_GREATER", New Native.Parameter() {Game.LocalPlayer, 1}) Then
+        ElseIf Native.Function.Call(Of Boolean)("IS_WANTED_LEVEL_GREATER", Game.LocalPlayer, 1) Then
             Return 2
-        ElseIf Native.Function.Call(Of Boolean)("IS_WANTED_LEVEL_GREATER", New Native.Parameter() {Game.LocalPlayer, 0}) Then
+        ElseIf Native.Function.Call(Of Boolean)("IS_WANTED_LEVEL_GREATER", Game.LocalPlayer, 0) Then
             Return 1
         Else
             Return 0
@@ -335,11 +335,11 @@ Partial Public Class SomeNativeCalls
             If bGetGameViewPortID Then
                 bGetGameViewPortID = False
                 Dim p As New Pointer(GetType(Integer))
-                Native.Function.Call("GET_GAME_VIEWPORT_ID", New Native.Parameter() {p})
+                Native.Function.Call("GET_GAME_VIEWPORT_ID", p)
                 gameViewPortID = CInt(p.Value)
             End If
             ' The X and Y results are read back from the two pointer fields after the call.
-            Native.Function.Call("GET_VIEWPORT_POSITION_OF_COORD", New Native.Parameter() {posOn3D.X, posOn3D.Y, posOn3D.Z, gameViewPortID, X_3dTo2d_Pointer, Y_3dTo2d_Pointer})
+            Native.Function.Call("GET_VIEWPORT_POSITION_OF_COORD", posOn3D.X, posOn3D.Y, posOn3D.Z, gameViewPortID, X_3dTo2d_Pointer, Y_3dTo2d_Pointer)
             Return New Vector2(CSng(X_3dTo2d_Pointer.Value), CSng(Y_3dTo2d_Pointer.Value))
         Catch
 
